@@ -737,6 +737,31 @@ Public Class DBConn
         Return objResult
     End Function
 
+    ''' <summary>
+    ''' Like SQLScalar, with each value passed as a parameter for the next ? in SQLstr. Only the
+    ''' logbook types, Access and SQLite, take it; the others give -1.
+    ''' </summary>
+    Public Function SQLScalar(ByVal SQLstr As String, ByVal ParamArray Values() As Object) As Object
+        Dim Command As IDbCommand
+        If (m_DBType = DBTypes.AccessDB) OrElse (m_DBType = DBTypes.SqlServerCE) Then
+            Command = New System.Data.OleDb.OleDbCommand(SQLstr, m_ConnOle)
+        ElseIf (m_DBType = DBTypes.SQLiteDB) Then
+            Command = New System.Data.SQLite.SQLiteCommand(SQLstr, m_ConnSqlite)
+        Else
+            Return -1
+        End If
+        For Each Value As Object In Values
+            Dim Parameter As IDbDataParameter = Command.CreateParameter
+            Parameter.Value = Value
+            Command.Parameters.Add(Parameter)
+        Next
+        Try
+            Return Command.ExecuteScalar
+        Catch
+            Return -1
+        End Try
+    End Function
+
     Private Sub HandleRowUpdated(ByVal sender As Object, ByVal e As System.Data.OleDb.OleDbRowUpdatedEventArgs)
         If e.Status = UpdateStatus.Continue AndAlso _
            e.StatementType = StatementType.Insert Then

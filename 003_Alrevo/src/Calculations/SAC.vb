@@ -159,7 +159,7 @@ Namespace Calculations
                 ToNumericSng(DBRow("PresS")) > ToNumericSng(DBRow("PresE")) And
                 ToNumericSng(DBRow("Tanksize")) > 0.0 And ToNumericInt(DBRow("SupplyType")) = 0 Then
                 'Primary: Profile
-                If Converter.ToNormalString(DBRow("Profile")).Length > 0 And
+                If Converter.Format.ToNormalString(DBRow("Profile")).Length > 0 And
                     ToNumericInt(DBRow("ProfileInt")) > 0 Then
                     Dim ProfileB As ProfileBuilder
                     ProfileB = New ProfileBuilder(ToNumericInt(DBRow("ProfileInt")),
@@ -201,7 +201,7 @@ Namespace Calculations
                 ToNumericSng(DBRow("PresS")) > ToNumericSng(DBRow("PresE")) And
                 ToNumericSng(DBRow("Tanksize")) > 0.0 And ToNumericInt(DBRow("SupplyType")) = 0 Then
                 'Primary: Profile
-                If Converter.ToNormalString(DBRow("Profile")).Length > 0 And
+                If Converter.Format.ToNormalString(DBRow("Profile")).Length > 0 And
                     ToNumericInt(DBRow("ProfileInt")) > 0 Then
                     Dim ProfileB As ProfileBuilder
                     ProfileB = New ProfileBuilder(ToNumericInt(DBRow("ProfileInt")),

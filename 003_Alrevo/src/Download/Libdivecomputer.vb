@@ -821,7 +821,7 @@ Public Class Libdivecomputer
         Dim Status As DeviceStatusEnum
 
         Dim ptrEvent As IntPtr
-        Dim eventCallback As New device_event_callback(AddressOf EventCallback)
+        Dim eventCallback As New device_event_callback(AddressOf Me.EventCallback)
         Dim calledback As dive_callback = New dive_callback(AddressOf SensusUltraCallback)
         Dim m_Events As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
                                DeviceEvent.DEVICE_EVENT_PROGRESS Or
@@ -901,7 +901,7 @@ Public Class Libdivecomputer
         Dim Status As DeviceStatusEnum
 
         Dim ptrEvent As IntPtr
-        Dim eventCallback As New device_event_callback(AddressOf EventCallback)
+        Dim eventCallback As New device_event_callback(AddressOf Me.EventCallback)
         Dim calledback As dive_callback = New dive_callback(AddressOf UwatecSmartCallback)
         Dim m_Events As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
                                DeviceEvent.DEVICE_EVENT_PROGRESS Or
@@ -989,7 +989,7 @@ Public Class Libdivecomputer
         Dim Status As DeviceStatusEnum
 
         Dim ptrEvent As IntPtr
-        Dim eventCallback As New device_event_callback(AddressOf EventCallback)
+        Dim eventCallback As New device_event_callback(AddressOf Me.EventCallback)
         Dim m_Events As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
                                DeviceEvent.DEVICE_EVENT_PROGRESS Or
                                DeviceEvent.DEVICE_EVENT_DEVINFO Or
@@ -1069,7 +1069,7 @@ Public Class Libdivecomputer
 
         Dim Status As DeviceStatusEnum
         Dim ptrEvent As IntPtr
-        Dim eventCallback As New device_event_callback(AddressOf EventCallback)
+        Dim eventCallback As New device_event_callback(AddressOf Me.EventCallback)
         Dim m_Events As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
                                DeviceEvent.DEVICE_EVENT_PROGRESS Or
                                DeviceEvent.DEVICE_EVENT_DEVINFO Or
@@ -1138,7 +1138,7 @@ Public Class Libdivecomputer
         Dim Status As DeviceStatusEnum
 
         Dim ptrEvent As IntPtr
-        Dim eventCallback As New device_event_callback(AddressOf EventCallback)
+        Dim eventCallback As New device_event_callback(AddressOf Me.EventCallback)
         Dim calledback As dive_callback = New dive_callback(AddressOf UniversalCallback)
         Dim m_Events As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
                                DeviceEvent.DEVICE_EVENT_PROGRESS Or

@@ -423,6 +423,15 @@ Public Class LibdivecomputerParser
         Dim dcStatus As Libdivecomputer.DeviceStatusEnum
         dcStatus = dc_parser_destroy(Parser)
     End Sub
+    ''' <summary>
+    ''' The dive's start; False when the library cannot give it.
+    ''' </summary>
+    Public Function GetDateTime(ByRef DateTime As DateTime) As Boolean
+        Dim Value As dc_datetime_t
+        If dc_parser_get_datetime(Parser, Value) <> Libdivecomputer.DeviceStatusEnum.DC_STATUS_SUCCESS Then Return False
+        DateTime = New DateTime(Value.year, Value.month, Value.day, Value.hour, Value.minute, Value.second)
+        Return True
+    End Function
     Public Function GetHeaderValue(FieldType As parser_field_type_t) As Object
         Return GetHeaderValue(FieldType, 0UI)
     End Function

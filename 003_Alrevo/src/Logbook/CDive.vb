@@ -17,6 +17,14 @@ Public Enum eSupplyType
     CCR = 2
 End Enum
 
+''' <summary>
+''' The SupplyType stored with a dive or tank: any value other than SingleTank is a rebreather.
+''' </summary>
+Public Enum SupplyType
+    SingleTank = 0
+    Rebreather = 1
+End Enum
+
 Public Enum eTankType
     Unknown = 0
     Alu = 1
