@@ -3,7 +3,6 @@ Imports Microsoft.Win32
 Public Class Form1
 
     Private SbDB As New DBConn
-    Private ImpConv As New ImperialConvert
     Private Profile As New Logbook.ProfileBuilder
 
     Dim Server As String
@@ -198,29 +197,29 @@ ByVal e As System.EventArgs) Handles Me.Load
                                     ' from the plain one. A missing column is skipped by the error
                                     ' 5 handler, so the value comes from whichever column exists;
                                     ' when both exist, the plain one wins.
-                                    .Item("Depth") = ImpConv.impConv(DFTable.Rows(dPoint)("XMaxDepth"), ImperialConvert.impConvert.FeetToMeter, 2, False, True)
-                                    .Item("Depth") = ImpConv.impConv(DFTable.Rows(dPoint)("MaxDepth"), ImperialConvert.impConvert.FeetToMeter, 2, False, True)
+                                    .Item("Depth") = Calculations.Units.impConvert(DFTable.Rows(dPoint)("XMaxDepth"), Calculations.Units.eConvType.FeetToMeter, 2, False, True)
+                                    .Item("Depth") = Calculations.Units.impConvert(DFTable.Rows(dPoint)("MaxDepth"), Calculations.Units.eConvType.FeetToMeter, 2, False, True)
 
-                                    .Item("Watertemp") = ImpConv.impConv(DFTable.Rows(dPoint)("XTempBottom"), ImperialConvert.impConvert.FahrenhToCelsius, 2, False, True)
-                                    .Item("Watertemp") = ImpConv.impConv(DFTable.Rows(dPoint)("TempBottom"), ImperialConvert.impConvert.FahrenhToCelsius, 2, False, True)
+                                    .Item("Watertemp") = Calculations.Units.impConvert(DFTable.Rows(dPoint)("XTempBottom"), Calculations.Units.eConvType.FahrenhToCelsius, 2, False, True)
+                                    .Item("Watertemp") = Calculations.Units.impConvert(DFTable.Rows(dPoint)("TempBottom"), Calculations.Units.eConvType.FahrenhToCelsius, 2, False, True)
 
-                                    .Item("PresS") = ImpConv.impConv(DFTable.Rows(dPoint)("XTankStart"), ImperialConvert.impConvert.PsiToBar, 2, False, True)
-                                    .Item("PresS") = ImpConv.impConv(DFTable.Rows(dPoint)("TankStart"), ImperialConvert.impConvert.PsiToBar, 2, False, True)
+                                    .Item("PresS") = Calculations.Units.impConvert(DFTable.Rows(dPoint)("XTankStart"), Calculations.Units.eConvType.PsiToBar, 2, False, True)
+                                    .Item("PresS") = Calculations.Units.impConvert(DFTable.Rows(dPoint)("TankStart"), Calculations.Units.eConvType.PsiToBar, 2, False, True)
 
-                                    .Item("PresE") = ImpConv.impConv(DFTable.Rows(dPoint)("XTankEnd"), ImperialConvert.impConvert.PsiToBar, 2, False, True)
-                                    .Item("PresE") = ImpConv.impConv(DFTable.Rows(dPoint)("TankEnd"), ImperialConvert.impConvert.PsiToBar, 2, False, True)
+                                    .Item("PresE") = Calculations.Units.impConvert(DFTable.Rows(dPoint)("XTankEnd"), Calculations.Units.eConvType.PsiToBar, 2, False, True)
+                                    .Item("PresE") = Calculations.Units.impConvert(DFTable.Rows(dPoint)("TankEnd"), Calculations.Units.eConvType.PsiToBar, 2, False, True)
 
-                                    .Item("Tanksize") = ImpConv.impConv(DFTable.Rows(dPoint)("XTanksize"), ImperialConvert.impConvert.CuftToLiter, 2, False, True)
-                                    .Item("Tanksize") = ImpConv.impConv(DFTable.Rows(dPoint)("Tanksize"), ImperialConvert.impConvert.CuftToLiter, 2, False, True)
+                                    .Item("Tanksize") = Calculations.Units.impConvert(DFTable.Rows(dPoint)("XTanksize"), Calculations.Units.eConvType.CuftToLiter, 2, False, True)
+                                    .Item("Tanksize") = Calculations.Units.impConvert(DFTable.Rows(dPoint)("Tanksize"), Calculations.Units.eConvType.CuftToLiter, 2, False, True)
 
-                                    .Item("Airtemp") = ImpConv.impConv(DFTable.Rows(dPoint)("XAirTemperature"), ImperialConvert.impConvert.FahrenhToCelsius, 2, False, True)
-                                    .Item("Airtemp") = ImpConv.impConv(DFTable.Rows(dPoint)("AirTemperature"), ImperialConvert.impConvert.FahrenhToCelsius, 2, False, True)
+                                    .Item("Airtemp") = Calculations.Units.impConvert(DFTable.Rows(dPoint)("XAirTemperature"), Calculations.Units.eConvType.FahrenhToCelsius, 2, False, True)
+                                    .Item("Airtemp") = Calculations.Units.impConvert(DFTable.Rows(dPoint)("AirTemperature"), Calculations.Units.eConvType.FahrenhToCelsius, 2, False, True)
 
-                                    .Item("PresW") = ImpConv.impConv(DFTable.Rows(dPoint)("XTankWP"), ImperialConvert.impConvert.PsiToBar, 2, False, True)
-                                    .Item("PresW") = ImpConv.impConv(DFTable.Rows(dPoint)("TankWP"), ImperialConvert.impConvert.PsiToBar, 2, False, True)
+                                    .Item("PresW") = Calculations.Units.impConvert(DFTable.Rows(dPoint)("XTankWP"), Calculations.Units.eConvType.PsiToBar, 2, False, True)
+                                    .Item("PresW") = Calculations.Units.impConvert(DFTable.Rows(dPoint)("TankWP"), Calculations.Units.eConvType.PsiToBar, 2, False, True)
 
-                                    .Item("Weight") = ImpConv.impConv(Double.Parse(Main.NullCheck(DFTable.Rows(dPoint)("XWeights"), Main.FTyp.Zahl)), ImperialConvert.impConvert.LbsToKg, 2, False, True)
-                                    .Item("Weight") = ImpConv.impConv(Double.Parse(Main.NullCheck(DFTable.Rows(dPoint)("Weights"), Main.FTyp.Zahl)), ImperialConvert.impConvert.LbsToKg, 2, False, True)
+                                    .Item("Weight") = Calculations.Units.impConvert(Double.Parse(Main.NullCheck(DFTable.Rows(dPoint)("XWeights"), Main.FTyp.Zahl)), Calculations.Units.eConvType.LbsToKg, 2, False, True)
+                                    .Item("Weight") = Calculations.Units.impConvert(Double.Parse(Main.NullCheck(DFTable.Rows(dPoint)("Weights"), Main.FTyp.Zahl)), Calculations.Units.eConvType.LbsToKg, 2, False, True)
                                 Else
 
                                     .Item("Depth") = DFTable.Rows(dPoint)("XMaxDepth")
@@ -325,7 +324,7 @@ ByVal e As System.EventArgs) Handles Me.Load
                                     Depth = SbDB.DBTable.Rows(0)("ProfileValue")
 
                                     If optImperial.Checked Then
-                                        Depth = ImpConv.impConv(Depth, ImperialConvert.impConvert.FeetToMeter, 2, False, False)
+                                        Depth = Calculations.Units.impConvert(Depth, Calculations.Units.eConvType.FeetToMeter, 2, False, False)
                                     End If
 
                                     ' The first sample is appended here so the loop can compare
@@ -349,7 +348,7 @@ ByVal e As System.EventArgs) Handles Me.Load
                                                 Depth = SbDB.DBTable.Rows(n)("ProfileValue")
 
                                                 If optImperial.Checked Then
-                                                    Depth = ImpConv.impConv(Depth, ImperialConvert.impConvert.FeetToMeter, 2, False, False)
+                                                    Depth = Calculations.Units.impConvert(Depth, Calculations.Units.eConvType.FeetToMeter, 2, False, False)
                                                 End If
 
                                                 Profile.Append1(Depth)
@@ -360,7 +359,7 @@ ByVal e As System.EventArgs) Handles Me.Load
                                             Depth = SbDB.DBTable.Rows(n)("ProfileValue")
 
                                             If optImperial.Checked Then
-                                                Depth = ImpConv.impConv(Depth, ImperialConvert.impConvert.FeetToMeter, 2, False, False)
+                                                Depth = Calculations.Units.impConvert(Depth, Calculations.Units.eConvType.FeetToMeter, 2, False, False)
                                             End If
 
                                             Profile.Append1(Depth)
@@ -407,7 +406,7 @@ ByVal e As System.EventArgs) Handles Me.Load
                                                     tTemp = ProfilPoint.Rows(dtB)("ProfileValue")
 
                                                     If optImperial.Checked Then
-                                                        tTemp = ImpConv.impConv(tTemp, ImperialConvert.impConvert.FahrenhToCelsius, 2, False, False)
+                                                        tTemp = Calculations.Units.impConvert(tTemp, Calculations.Units.eConvType.FahrenhToCelsius, 2, False, False)
                                                     End If
 
                                                     dtB += 1
@@ -419,7 +418,7 @@ ByVal e As System.EventArgs) Handles Me.Load
                                                     tPresS = WP.Rows(dtT)("ProfileValue")
 
                                                     If optImperial.Checked Then
-                                                        tPresS = ImpConv.impConv(tPresS, ImperialConvert.impConvert.PsiToBar, 2, False, False)
+                                                        tPresS = Calculations.Units.impConvert(tPresS, Calculations.Units.eConvType.PsiToBar, 2, False, False)
                                                     End If
 
                                                     dtT += 1
@@ -501,7 +500,7 @@ ByVal e As System.EventArgs) Handles Me.Load
                                                     p5Temp = AtempCal.Rows(iAtemp)("ProfileValue")
 
                                                     If optImperial.Checked Then
-                                                        p5Temp = ImpConv.impConv(p5Temp, ImperialConvert.impConvert.FeetToMeter, 2, False, False)
+                                                        p5Temp = Calculations.Units.impConvert(p5Temp, Calculations.Units.eConvType.FeetToMeter, 2, False, False)
                                                     End If
 
                                                     iAtemp += 1

@@ -18,7 +18,17 @@ Public Class DBConn
         SqlServerCE
     End Enum
 
+    ''' <summary>
+    ''' The SQL Server that serves a database file (SqlServerFile): the SQLEXPRESS user instance
+    ''' of SQL Server 2005 and 2008, or the LocalDB of SQL Server 2012.
+    ''' </summary>
+    Public Enum eSQLVersion
+        Ver2008
+        Ver2012
+    End Enum
+
     Private m_DBType As DBTypes = DBTypes.AccessDB
+    Private m_SQLVersion As eSQLVersion = eSQLVersion.Ver2008
     Private m_DBFile As String = ""
     Private m_DBServer As String = ""
     Private m_DBName As String = ""
@@ -75,6 +85,16 @@ Public Class DBConn
             ' DBServer and the credentials are substituted only when OpenDB runs, so they may be
             ' set in any order.
             m_DBType = Value
+            SetConnString()
+        End Set
+    End Property
+
+    Public Property SQLVersion() As eSQLVersion
+        Get
+            Return m_SQLVersion
+        End Get
+        Set(ByVal Value As eSQLVersion)
+            m_SQLVersion = Value
             SetConnString()
         End Set
     End Property
@@ -1056,6 +1076,9 @@ Public Class DBConn
                 m_ConnStrOle = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=%DBFILE%;Jet OLEDB:Database Password=%DBPASSWORD%"
             Case DBTypes.SqlServerFile
                 m_ConnStrSql = "Data Source=.\SQLEXPRESS;AttachDbFilename=%DBFILE%;Integrated Security=True;User Instance=True"
+                If m_SQLVersion = eSQLVersion.Ver2012 Then
+                    m_ConnStrSql = "Data Source=(LocalDB)\v11.0;AttachDbFilename=%DBFILE%;Integrated Security=True"
+                End If
             Case DBTypes.SqlServerDB
                 m_ConnStrSql = "Data Source=.\SQLEXPRESS;AttachDbFilename=%DBFILE%;Integrated Security=True;User Instance=True"
             Case DBTypes.MySqlDB
