@@ -110,4 +110,17 @@ Public Class ImportTests
         End With
     End Sub
 
+    <Fact>
+    Public Sub UpdateDBBringsAnOlderLogbookUpToTheLeastVersion()
+        Common.LogDB = New DBConn(DBConn.DBTypes.SQLiteDB)
+        Common.LogDB.DBFile = Path.GetTempFileName
+        Common.LogDB.OpenDB()
+        Common.LogDB.SQLQuery("CREATE TABLE DBInfo (DBVersion TEXT, UUID TEXT)")
+        Common.LogDB.SQLQuery("INSERT INTO DBInfo VALUES ('4.0.0.5', 'x')")
+        Assert.True(Tools.Database.UpdateDB())
+        Assert.True(Common.LogDB.TableExists("Tank"))
+        Assert.Equal(Common.MinDBVersion, New Version(CStr(Common.LogDB.SQLScalar("SELECT DBVersion FROM DBInfo"))))
+        Common.LogDB.CloseDB()
+    End Sub
+
 End Class
