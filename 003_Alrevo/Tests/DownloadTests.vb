@@ -46,7 +46,7 @@ Public Class DownloadTests
     Public Sub DownloadTurnsEveryDiveOfTheComputerIntoALogbookDive()
         Dim ErrNr As Libdivecomputer.DeviceStatusEnum
         Dim Port As String = WritePort("serial 4711",
-                                       "dive 2024-05-01 10:30:00", "0 0 24.5 200", "60 12.5 21.0 180", "120 18.0 19.5 150", "180 0 23.0 140",
+                                       "dive 2024-05-01 10:30:45", "0 0 24.5 200", "60 12.5 21.0 180", "120 18.0 19.5 150", "180 0 23.0 140",
                                        "dive 2024-05-02 09:00:00", "0 0 26 210", "60 8.0 25 195", "gas 32 0", "120 10 24.5 170", "180 0 27.5 160")
         Dim Dives = Download(Port, ErrNr)
         Assert.Equal(Libdivecomputer.DeviceStatusEnum.DC_STATUS_SUCCESS, ErrNr)

@@ -424,12 +424,13 @@ Public Class LibdivecomputerParser
         dcStatus = dc_parser_destroy(Parser)
     End Sub
     ''' <summary>
-    ''' The dive's start; False when the library cannot give it.
+    ''' The dive's start on the whole minute, as the logbook keeps it (the seconds are dropped);
+    ''' False when the library cannot give it.
     ''' </summary>
     Public Function GetDateTime(ByRef DateTime As DateTime) As Boolean
         Dim Value As dc_datetime_t
         If dc_parser_get_datetime(Parser, Value) <> Libdivecomputer.DeviceStatusEnum.DC_STATUS_SUCCESS Then Return False
-        DateTime = New DateTime(Value.year, Value.month, Value.day, Value.hour, Value.minute, Value.second)
+        DateTime = New DateTime(Value.year, Value.month, Value.day, Value.hour, Value.minute, 0)
         Return True
     End Function
     Public Function GetHeaderValue(FieldType As parser_field_type_t) As Object
