@@ -85,4 +85,25 @@ Public Class ImportRulesTests
         Assert.Equal("003002006", Profile(4))
     End Sub
 
+    <Fact>
+    Public Sub ProfileTanksAreSetAndTheirSwitchesFound()
+        Dim Profile As New Logbook.ProfileBuilder
+        Profile.Clear()
+        For Each Depth As Single In {3.0F, 10.0F, 4.0F}
+            Profile.Append1(Depth)
+        Next
+        Profile.CalcValues()
+        ' Without a tank profile, SetTankID builds one on the depth samples.
+        Profile.SetTankID(2)
+        Assert.Equal({2, 2, 2}, Enumerable.Range(0, 3).Select(Function(i) Profile.GetTankID(i)))
+
+        ' Samples appended without a recount: the last sample is the nearest switch point.
+        Dim Tanks As New Logbook.ProfileBuilder
+        Tanks.Clear()
+        For Each Tank As Integer In {1, 0, 0, 0}
+            Tanks.Append2(20, 200, Tank, 0)
+        Next
+        Assert.Equal(3L, Tanks.GetGasSwitchNear(3))
+    End Sub
+
 End Class

@@ -19,6 +19,7 @@ Public Class Form1
     Private ImpBuddy As Boolean
     Private ImpEquipment As Boolean
     Private ImpTrip As Boolean
+    Private LogbookFile As String
 
     Private Sub Form1_Load(ByVal sender As System.Object, _
 ByVal e As System.EventArgs) Handles Me.Load
@@ -125,7 +126,7 @@ ByVal e As System.EventArgs) Handles Me.Load
 
         'Diving Log Logbuch
         DBL.DBType = DBConn.DBTypes.AccessDB
-        DBL.DBFile = txtAlreVo.Text
+        DBL.DBFile = LogbookFile
 
         'Logbuch nach letzter Dnummer und nummer scannen
         If Not DBL.OpenDB() Then
@@ -313,7 +314,7 @@ ByVal e As System.EventArgs) Handles Me.Load
                                 'Profil
                                 SbDB.LoadData("SELECT * FROM Profiles WHERE DiveID = " & DFTable.Rows(dPoint)("DiveID") & " AND Series = 2 ORDER BY DiveTime", "Profile")
 
-                                If SbDB.DBTable.Rows.Count > 0 Then
+                                If SbDB.DBTable.Rows.Count > 1 Then
                                     ' The time between the first two depth samples becomes the
                                     ' profile's sample interval. Every later time is treated as a
                                     ' multiple of it, and it is also stored as ProfileInt.
@@ -374,6 +375,10 @@ ByVal e As System.EventArgs) Handles Me.Load
                                     If ProfilPoint.Rows.Count > 0 Then
                                         HasTemp = True
                                         tTemp = ProfilPoint.Rows(0)("ProfileValue")
+
+                                        If optImperial.Checked Then
+                                            tTemp = Calculations.Units.impConvert(tTemp, Calculations.Units.eConvType.FahrenhToCelsius, 2, False, False)
+                                        End If
                                     Else
                                         HasTemp = False
                                         tTemp = 0
@@ -386,6 +391,10 @@ ByVal e As System.EventArgs) Handles Me.Load
                                     If WP.Rows.Count > 0 Then
                                         HasTank = True
                                         tPresS = WP.Rows(0)("ProfileValue")
+
+                                        If optImperial.Checked Then
+                                            tPresS = Calculations.Units.impConvert(tPresS, Calculations.Units.eConvType.PsiToBar, 2, False, False)
+                                        End If
                                     Else
                                         HasTank = False
                                         tPresS = 0
@@ -398,11 +407,11 @@ ByVal e As System.EventArgs) Handles Me.Load
                                         dtT = 0
 
                                         ' Step i stands for time i * startTime. A sample is taken
-                                        ' only when its DiveTime equals that product exactly;
-                                        ' otherwise the last value is carried forward.
+                                        ' at the first step that reaches its DiveTime; until the
+                                        ' next one, the last value is carried forward.
                                         For i = 1 To Profile.ProfilePoints(1)
                                             If dtB < ProfilPoint.Rows.Count Then
-                                                If ProfilPoint.Rows(dtB)("DiveTime") = i * startTime Then
+                                                If ProfilPoint.Rows(dtB)("DiveTime") <= i * startTime Then
                                                     tTemp = ProfilPoint.Rows(dtB)("ProfileValue")
 
                                                     If optImperial.Checked Then
@@ -414,7 +423,7 @@ ByVal e As System.EventArgs) Handles Me.Load
                                             End If
 
                                             If dtT < WP.Rows.Count Then
-                                                If WP.Rows(dtT)("DiveTime") = i * startTime Then
+                                                If WP.Rows(dtT)("DiveTime") <= i * startTime Then
                                                     tPresS = WP.Rows(dtT)("ProfileValue")
 
                                                     If optImperial.Checked Then
@@ -464,6 +473,10 @@ ByVal e As System.EventArgs) Handles Me.Load
                                     If AtempCal.Rows.Count > 0 Then
                                         HasP5Temp = True
                                         p5Temp = AtempCal.Rows(0)("ProfileValue")
+
+                                        If optImperial.Checked Then
+                                            p5Temp = Calculations.Units.impConvert(p5Temp, Calculations.Units.eConvType.FeetToMeter, 2, False, False)
+                                        End If
                                     Else
                                         HasP5Temp = False
                                         p5Temp = 0
@@ -479,24 +492,25 @@ ByVal e As System.EventArgs) Handles Me.Load
                                         iAtemp = 0
 
                                         ' This uses the same step rule as the series 5 and 9 loop:
-                                        ' exact time match, else the previous value repeats.
+                                        ' a sample is taken at the first step that reaches its
+                                        ' time, else the previous value repeats.
                                         For i = 1 To Profile.ProfilePoints(1)
                                             If dtB < Dtank.Rows.Count Then
-                                                If Dtank.Rows(dtB)("DiveTime") = i * startTime Then
+                                                If Dtank.Rows(dtB)("DiveTime") <= i * startTime Then
                                                     p4Tank = Dtank.Rows(dtB)("ProfileValue")
                                                     dtB += 1
                                                 End If
                                             End If
 
                                             If dtT < Atemp.Rows.Count Then
-                                                If Atemp.Rows(dtT)("DiveTime") = i * startTime Then
+                                                If Atemp.Rows(dtT)("DiveTime") <= i * startTime Then
                                                     p4Depth = Atemp.Rows(dtT)("ProfileValue")
                                                     dtT += 1
                                                 End If
                                             End If
 
                                             If iAtemp < AtempCal.Rows.Count Then
-                                                If AtempCal.Rows(iAtemp)("DiveTime") = i * startTime Then
+                                                If AtempCal.Rows(iAtemp)("DiveTime") <= i * startTime Then
                                                     p5Temp = AtempCal.Rows(iAtemp)("ProfileValue")
 
                                                     If optImperial.Checked Then
@@ -522,8 +536,8 @@ ByVal e As System.EventArgs) Handles Me.Load
 
 
                                 Else
-                                    ' Without series 2 depth samples no profile is built, and
-                                    ' ProfileInt stays unset.
+                                    ' Without two series 2 depth samples there is no interval, so
+                                    ' no profile is built, and ProfileInt stays unset.
                                     .Item("Profile") = ""
                                 End If
 
@@ -757,8 +771,9 @@ ByVal e As System.EventArgs) Handles Me.Load
         Exit Sub
 
 ErrHandler:
-        ' Any error other than 5 shows its number and text and ends Import. Inside the dive loop
-        ' this happens before UpdateData, so none of that run's dives are written.
+        ' Any error other than 5 shows its number and text, closes both databases and ends Import.
+        ' Inside the dive loop this happens before UpdateData, so none of that run's dives are
+        ' written.
         Select Case Err.Number
             Case 5
                 IgnoreColum += 1
@@ -767,6 +782,9 @@ ErrHandler:
         End Select
 
         MessageBox.Show("Error " & Err.Number & vbCrLf & vbCrLf & Err.Description, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+
+        SbDB.CloseDB()
+        DBL.CloseDB()
 
     End Sub
 
@@ -830,8 +848,8 @@ ErrHandler:
 
                     ListBox1.Items.Add(n)
                 Next
-                SbDB.CloseDB()
             End If
+            SbDB.CloseDB()
         Else
 
             ' A failed connection shows advice only on Windows Vista or later without admin
@@ -923,8 +941,9 @@ ErrHandler:
 
                 ToImport = ListBox1.SelectedItems.Count
 
-                ' The options are copied to fields before the worker starts, so Import reads these
-                ' fields rather than the check boxes.
+                ' The logbook path and the options are copied to fields before the worker starts,
+                ' so Import reads these fields rather than the controls.
+                LogbookFile = txtAlreVo.Text
                 ImpPlace = chkImpPlace.Checked
                 ImpBuddy = chkImpBuddy.Checked
                 ImpEquipment = chkImpEquipment.Checked

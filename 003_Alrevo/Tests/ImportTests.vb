@@ -13,6 +13,40 @@ Public Class ImportTests
         Return Dive
     End Function
 
+    ''' <summary>
+    ''' The import format that the tests play: it reads locations as an importer does.
+    ''' </summary>
+    Private Class LocationImport
+        Inherits ImportBase
+
+        Public Overrides Sub CreatePreview()
+        End Sub
+
+        Public Overrides Sub Import()
+        End Sub
+
+        Public Function ReadLocation(ByVal Location As String) As Logbook.Dive
+            Dim Dive As New Logbook.Dive
+            AssignLocation(Dive, Location)
+            Return Dive
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub ImportSplitsLocationsAndNumbersAfterTheLastDive()
+        Dim Import As New LocationImport
+        Import.SplitLocation = True
+        Dim Dive As Logbook.Dive = Import.ReadLocation("Egypt, Hurghada, Careless Reef")
+        Assert.Equal({"Egypt", "Hurghada", "Careless Reef"}, {Dive.Country, Dive.City, Dive.Place})
+
+        Dim Table As New DataTable
+        Table.Columns.Add("Number", GetType(Integer))
+        Table.Rows.Add(7)
+        Table.Rows.Add(DBNull.Value)
+        Import.DiveTable = Table
+        Assert.Equal(0, Import.LastDiveNumber)
+    End Sub
+
     <Fact>
     Public Sub GetLastDiveNumberReadsTheLastRow()
         Dim Table As New DataTable
@@ -81,6 +115,9 @@ Public Class ImportTests
             Assert.True(.ColumnExists("SortOrd", "Tank"))
             Assert.False(.ColumnExists("SortOrd", "Logbook"))
             Assert.Equal(1L, .GetNextID("Logbook"))
+            .SQLQuery("INSERT INTO Logbook (ID, Number) VALUES (1, 1), (2, 2)")
+            Assert.True(.IDExists("Logbook", 2))
+            .SQLQuery("DELETE FROM Logbook")
 
             Dim Table As New DataTable("Logbook")
             Dim Adapter As New System.Data.SQLite.SQLiteDataAdapter("SELECT * FROM Logbook", LogFile.Insert(0, "Data Source="))

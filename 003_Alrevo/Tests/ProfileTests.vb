@@ -31,6 +31,23 @@ Public Class ProfileTests
     End Sub
 
     <Fact>
+    Public Sub EmptyTracksGiveZeroStatistics()
+        Dim Profile As New ProfileBuilder
+        Profile.Clear()
+        Profile.Interval = 60
+        ' Shallower than the SAC depth threshold, and with no temperature track.
+        Profile.Append1(0.2F, "00000")
+        Profile.CalcValues()
+        Assert.Equal(0.0F, Profile.AvgDepth(True))
+        Assert.Equal(0.0F, Profile.AvgTemp(True))
+        Assert.Equal(1.0F, Profile.DiveTime)
+
+        Profile.Clear()
+        Profile.CalcValues()
+        Assert.Equal(0.0F, Profile.DiveTime)
+    End Sub
+
+    <Fact>
     Public Sub SacOfATankCountsTwinSetsAndWorkingPressure()
         Dim Single12 As New Tank(1, "", 21, 0)
         Single12.Tanksize = 12
@@ -46,6 +63,10 @@ Public Class ProfileTests
 
         Single12.PresE = 250
         Assert.Equal(0.0F, SAC.GetSAC(Single12, SAC.SACUnit.LiterPerMin))
+
+        ' Imperial without a working pressure: 3000 to 1000 psi from an 80 cu ft tank in 50
+        ' minutes at 10 m.
+        Assert.Equal(0.557F, SAC.GetSAC(3000.0F, 1000.0F, 0.0F, 80.0F, 50.0F, 10.0F, False), 3)
 
         Dim Tanks As New Dictionary(Of Integer, Tank)
         Tanks.Add(1, New Tank(1, "", 21, 0) With {.Divetime = 10, .SAC = 14})

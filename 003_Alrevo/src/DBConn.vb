@@ -409,7 +409,7 @@ Public Class DBConn
             m_ConnOle.Close()
         ElseIf (m_DBType = DBTypes.MySqlDB) Then
             m_ConnMySql.Close()
-        ElseIf (m_DBType = DBTypes.SqlServerFile) Then
+        ElseIf (m_DBType = DBTypes.SqlServerFile) Or (m_DBType = DBTypes.SqlServerDB) Then
             m_ConnSql.Close()
         ElseIf (m_DBType = DBTypes.SQLiteDB) Then
             m_ConnSqlite.Close()
@@ -531,8 +531,8 @@ Public Class DBConn
                 Dim odbcCMB As New System.Data.Odbc.OdbcCommandBuilder(m_DataAdapterMySql)
                 Try
                     ' Same order as the OLE case: quotes first, then Update.
-                    odbcCMB.QuotePrefix = "["
-                    odbcCMB.QuoteSuffix = "]"
+                    odbcCMB.QuotePrefix = "`"
+                    odbcCMB.QuoteSuffix = "`"
                     m_DataAdapterMySql.Update(DBTable)
                 Catch ex As Exception
                     MessageBox.Show(ex.GetBaseException.Message)
@@ -589,8 +589,8 @@ Public Class DBConn
     Public Sub UpdateData(ByVal NewDataSet As DataSet, ByVal Tabelle As String, ByVal AdapterMySql As System.Data.Odbc.OdbcDataAdapter)
         Dim odbcCMB As New System.Data.Odbc.OdbcCommandBuilder(AdapterMySql)
         Try
-            odbcCMB.QuotePrefix = "["
-            odbcCMB.QuoteSuffix = "]"
+            odbcCMB.QuotePrefix = "`"
+            odbcCMB.QuoteSuffix = "`"
             AdapterMySql.Update(NewDataSet, Tabelle)
         Catch ex As Exception
             MessageBox.Show(ex.GetBaseException.Message)
@@ -668,7 +668,7 @@ Public Class DBConn
             Else
                 intResult = -1
             End If
-        ElseIf (m_DBType = DBTypes.SqlServerFile) Then
+        ElseIf (m_DBType = DBTypes.SqlServerFile) Or (m_DBType = DBTypes.SqlServerDB) Then
             If (m_ConnSql.State = ConnectionState.Open) Then
                 m_CommandSql = New System.Data.SqlClient.SqlCommand(SQLstr, m_ConnSql)
                 Try
@@ -728,7 +728,7 @@ Public Class DBConn
             Else
                 Return -1
             End If
-        ElseIf (m_DBType = DBTypes.SqlServerFile) Then
+        ElseIf (m_DBType = DBTypes.SqlServerFile) Or (m_DBType = DBTypes.SqlServerDB) Then
             If (m_ConnSql.State = ConnectionState.Open) Then
                 m_CommandSql = New System.Data.SqlClient.SqlCommand(SQLstr, m_ConnSql)
                 Try
@@ -973,7 +973,7 @@ Public Class DBConn
         Dim cmdText As String
         Dim objResult As Object
 
-        cmdText = String.Format("SELECT Count(ID) AS IDCount FROM {0} HAVING ID={1}", TableName, ID)
+        cmdText = String.Format("SELECT Count(ID) AS IDCount FROM {0} WHERE ID={1}", TableName, ID)
         objResult = SQLScalar(cmdText)
         Return (CLng(objResult) > 0)
     End Function

@@ -254,6 +254,8 @@ Public Class frmDownload
                     ' or more rows. The remaining dives are not added.
                     If Common.IsRegistered = False AndAlso Common.LogDB.DBTable.Rows.Count >= 10 Then
                         MessageBox.Show(Common.lngDLL.LoadText(18140), Common.lngDLL.LoadText(2012), MessageBoxButton.OK, MessageBoxImage.Information)
+                        ' No fingerprint is saved for a dive that was not imported.
+                        CurDive = Nothing
                         Exit For
                     End If
                     NextNr = Import.ImportBase.AddDiveToTable(CurDive, Common.LogDB.DBTable)
@@ -269,7 +271,8 @@ Public Class frmDownload
                 lblStatus.Text = Common.lngDLL.LoadText(20008, ImportCount.ToString, DiveCount.ToString)
             End If
         Next
-        ' CurDive is the last dive the loop reached. Its Tag is handed to SaveFingerprint.
+        ' CurDive is the last dive the loop reached, unless the import stopped early. Its Tag is
+        ' handed to SaveFingerprint.
         If CurDive IsNot Nothing AndAlso CurDive.Tag IsNot Nothing Then
             clsUniversal.SaveFingerprint(CurDive.Tag)
         End If

@@ -9,8 +9,8 @@ Public Class frmError : Inherits Window
         imgIcon.Source = SystemTools.GetSystemIcon(System.Drawing.SystemIcons.Error)
         Me.Icon = imgIcon.Source
         ' Owner must be set for CenterOwner placement, and it keeps the dialog above the main
-        ' window.
-        Me.Owner = Application.Current.MainWindow
+        ' window. When this is the first window, it is the main window and has no owner.
+        If Application.Current.MainWindow IsNot Me Then Me.Owner = Application.Current.MainWindow
 
         ' Informationstext einfügen
         txtStackTrace.Text = ErrorMessage

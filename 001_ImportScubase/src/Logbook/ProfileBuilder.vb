@@ -447,7 +447,7 @@ Public Class ProfileBuilder
             ' Start of the next block for Mid (1-based), i x 12 + 1; block 3 starts at 25.
             Start = CLng(i * m_BlockLength1 + 1)
         Next
-        m_AvgDepth = CSng(m_AvgDepth / m_ProfilePoints1)
+        If m_ProfilePoints1 > 0 Then m_AvgDepth = CSng(m_AvgDepth / m_ProfilePoints1)
 
         ' Temperatur, Luftdruck und RBT ermitteln
         Start = 1
@@ -506,7 +506,7 @@ Public Class ProfileBuilder
             Start = CLng(i * m_BlockLength2 + 1)
         Next
 
-        m_AvgTemp = CSng(m_AvgTemp / m_ProfilePoints2)
+        If m_ProfilePoints2 > 0 Then m_AvgTemp = CSng(m_AvgTemp / m_ProfilePoints2)
 
         ' Eigenschaften Flasendruck und Pulsfrequenz initialisieren
         Start = 1
@@ -846,8 +846,8 @@ Public Class ProfileBuilder
         ' Right keeps the last n characters. Shorter values get leading zeros, longer ones lose
         ' their leading digits, and Tank keeps only its last digit. Example: Temp 21.5, Pres 200,
         ' Tank 1, RBT 45 gives "215"+"2000"+"1"+"045" = "21520001045".
-        TankString = Right(("000" & CStr(Math.Round(Temp, 1) * 10)), 3)
-        TankString &= Right(("0000" & CStr(Math.Round(Pres, 1) * 10)), 4)
+        TankString = Right(("000" & CStr(CInt(Math.Round(Temp, 1) * 10))), 3)
+        TankString &= Right(("0000" & CStr(CInt(Math.Round(Pres, 1) * 10))), 4)
         TankString &= Right(("0" & CStr(Tank)), 1)
         TankString &= Right(("000" & CStr(RBT)), 3)
         AppendProfile(TankString, 2)
@@ -882,8 +882,8 @@ Public Class ProfileBuilder
         Dim PHCString As String
         ' Example: Pres2 200, Pres3 50, HeartR 72, Comp 180 gives "2000"+"0500"+"072"+"180", 14
         ' characters.
-        PHCString = Right(("0000" & CStr(Math.Round(Pres2, 1) * 10)), 4)
-        PHCString &= Right(("0000" & CStr(Math.Round(Pres3, 1) * 10)), 4)
+        PHCString = Right(("0000" & CStr(CInt(Math.Round(Pres2, 1) * 10))), 4)
+        PHCString &= Right(("0000" & CStr(CInt(Math.Round(Pres3, 1) * 10))), 4)
         PHCString &= Right(("000" & CStr(HeartR)), 3)
         PHCString &= Right(("000" & CStr(Comp)), 3)
 
@@ -1131,12 +1131,14 @@ Public Class ProfileBuilder
         Dim Tank As String
         Dim TankID As String
         Dim i As Long
-        Dim ReturnValue As Long = m_ProfilePoints2 - 1
+        Dim ReturnValue As Long
         Dim Start As Integer
         Dim LastTank As Long
 
         ' Prev
         TankID = CStr(GetTankID(AtIndex))
+        ' GetTankID has recounted profile 2, so the forward side starts at its last block.
+        ReturnValue = m_ProfilePoints2 - 1
         For i = AtIndex To 0 Step -1
             Start = CInt(i * m_BlockLength2)
             ' Substring is 0-based, so Start + 7 is the 8th character of the block, the tank ID.
@@ -1440,6 +1442,7 @@ Public Class ProfileBuilder
     ''' <summary>
     ''' Appends one zero block per cached profile 1 block to profiles 2 to 5; other IDs do nothing.
     ''' Existing blocks are kept, so a profile that already had data ends up longer than profile 1.
+    ''' The block counts are recounted afterwards.
     ''' </summary>
     Public Sub CreateEmptyProfile(ByVal ProfileID As Integer)
         Dim i As Integer
@@ -1461,6 +1464,7 @@ Public Class ProfileBuilder
                     Append5()
                 Next
         End Select
+        CalcProfilePoints()
     End Sub
 
     Public Sub CopyToClipboard()

@@ -93,7 +93,7 @@ Namespace Calculations
                 PresS = Units.ToBar(PresS)
                 PresE = Units.ToBar(PresE)
                 TanksizeCuFt = Units.ToLiter(TanksizeCuFt)
-                Return GetSAC(PresS, PresE, TanksizeCuFt, Divetime, CInt(AvgDepth))
+                Return GetSAC(PresS, PresE, TanksizeCuFt, Divetime, CInt(AvgDepth), SACUnit.CuFtPerMin)
             Else
                 ' The used fraction of working pressure times the rated cubic-foot volume gives
                 ' surface cubic feet. Example: (3000 - 1000) / 3000 * 80 / (50 * (10 / 10 + 1)) is

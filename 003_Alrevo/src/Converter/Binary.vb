@@ -94,11 +94,10 @@ Public Class Binary
                     Binary = Binary & "1"
                 End If
             Next I
-            Dim lol As Single
+            Dim lol As Long
             ' The inverted string starts with 0, so this call always takes the unsigned branch.
             lol = BinToDez(Binary)
-            BinaryNumber = DezToBin(lol + 1)
-            BinToDez = CLng(-Val("&H" + BinToHex(BinaryNumber)))
+            BinToDez = -(lol + 1)
         End If
     End Function
     '******Wandelt eine Hexadezimalzahl in eine Dezimalzahl um. Bsp.: FF = 255******

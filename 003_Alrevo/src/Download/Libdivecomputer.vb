@@ -429,7 +429,7 @@ Public Class Libdivecomputer
     ''' <summary>
     ''' Dive callback for the Sensus Ultra, called once per dive by dc_device_foreach. A return of 1
     ''' lets enumeration go on and 0 stops it, so a stop date ends the download at the first dive
-    ''' older than that date. Only accepted blocks are added to m_DataList, one list item per byte.
+    ''' older than that date. Only accepted blocks are added to m_DataList, one list item per dive.
     ''' </summary>
     Private Function SensusUltraCallback(ByVal data() As Byte, ByVal size As UInteger, ByVal fingerprint() As Byte, ByVal fsize As UInteger, ByVal userdata As IntPtr) As Integer
 
@@ -465,7 +465,7 @@ Public Class Libdivecomputer
 
         End If
 
-        If Result = 1 Then m_DataList.AddRange(data)
+        If Result = 1 Then m_DataList.Add(data)
 
         Return Result
 
@@ -814,7 +814,7 @@ Public Class Libdivecomputer
                 Exit For
             End If
         Next
-        If gotDescriptor Is Nothing Then
+        If gotDescriptor Is Nothing OrElse gotDescriptor.Product <> "Sensus Ultra" Then
             Return DeviceStatusEnum.DC_STATUS_UNSUPPORTED
         End If
 
@@ -894,7 +894,7 @@ Public Class Libdivecomputer
                 Exit For
             End If
         Next
-        If gotDescriptor Is Nothing Then
+        If gotDescriptor Is Nothing OrElse gotDescriptor.Product <> "Smart Z" Then
             Return DeviceStatusEnum.DC_STATUS_UNSUPPORTED
         End If
 
@@ -982,7 +982,7 @@ Public Class Libdivecomputer
                 Exit For
             End If
         Next
-        If gotDescriptor Is Nothing Then
+        If gotDescriptor Is Nothing OrElse gotDescriptor.Product <> "Aladin" Then
             Return DeviceStatusEnum.DC_STATUS_UNSUPPORTED
         End If
 
@@ -1063,7 +1063,7 @@ Public Class Libdivecomputer
                 Exit For
             End If
         Next
-        If gotDescriptor Is Nothing Then
+        If gotDescriptor Is Nothing OrElse gotDescriptor.Product <> "Memomouse" Then
             Return DeviceStatusEnum.DC_STATUS_UNSUPPORTED
         End If
 

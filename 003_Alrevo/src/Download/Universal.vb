@@ -225,7 +225,10 @@ Public Class Universal
         ' fingerprint, and the caller then sets none.
         sqlQuery = String.Format("SELECT * FROM " & "Fingerprint" & " WHERE Manufacturer='{0}' AND Model='{1}' AND Serial='{2}' ORDER BY DLDate DESC", EscapeSql(DevDevice.Manufacturer), EscapeSql(DevDevice.DeviceName), DevInfo.Serial)
         dbConn.LoadData(sqlQuery, "Fingerprint")
-        If dbConn.DBTable.Rows.Count = 0 Then Return Nothing
+        If dbConn.DBTable.Rows.Count = 0 Then
+            dbConn.CloseDB()
+            Return Nothing
+        End If
 
         Fingerprint = dbConn.DBTable.Rows(0)("Fingerprint")
         dbConn.CloseDB()
@@ -250,8 +253,9 @@ Public Class Universal
         sqlQuery = String.Format("SELECT * FROM " & "Fingerprint" & " WHERE Manufacturer='{0}' AND Model='{1}'", EscapeSql(Manufacturer), EscapeSql(Model))
         dbConn.LoadData(sqlQuery, "Fingerprint")
 
-        If dbConn.DBTable.Rows.Count > 0 Then Return True
-        Return False
+        Dim Found As Boolean = dbConn.DBTable.Rows.Count > 0
+        dbConn.CloseDB()
+        Return Found
     End Function
     Public Function GetDeviceList() As List(Of Device)
         Return DevList

@@ -349,9 +349,7 @@ Public MustInherit Class ImportBase
         If InputString Is Nothing Then InputString = ""
         Index = InputString.IndexOf(SepString)
         If Index > -1 Then
-            ReDim OutputArray(1)
-            OutputArray(0) = InputString.Substring(0, Index)
-            OutputArray(1) = InputString.Substring(Index + SepString.Length)
+            OutputArray = InputString.Split({SepString}, StringSplitOptions.None)
         Else
             ReDim OutputArray(0)
             OutputArray(0) = InputString
@@ -371,7 +369,7 @@ Public MustInherit Class ImportBase
     Protected Sub SetLastDiveNumber()
         If IsNothing(m_DiveTable) = False Then
             If m_DiveTable.Rows.Count > 0 Then
-                m_LastDiveNumber = CInt(m_DiveTable.Rows(m_DiveTable.Rows.Count - 1)("Number"))
+                m_LastDiveNumber = Converter.Format.ToNumericInt(m_DiveTable.Rows(m_DiveTable.Rows.Count - 1)("Number"))
             Else
                 m_LastDiveNumber = 0
             End If

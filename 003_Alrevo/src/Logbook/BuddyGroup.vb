@@ -90,10 +90,10 @@ Namespace Logbook
         Public Sub AddBuddyString(ByVal strBuddies As String, ByVal strIDs As String)
             Dim bGBuddy() As String = Split(strBuddies, m_Seperator)
             Dim bGBuddyID() As String = Split(strIDs, ",")
-            ' Counts must match one to one, or the whole call adds nothing. IDs are split on a
-            ' bare "," while names use Seperator, so "Ann, Bob" with "3,7" gives Ann=3 and Bob=7.
-            ' CInt throws on a non-numeric ID.
-            If bGBuddy.Length = bGBuddyID.Length Then
+            ' Counts must match one to one, or the whole call adds nothing; so does an empty ID
+            ' string. IDs are split on a bare "," while names use Seperator, so "Ann, Bob" with
+            ' "3,7" gives Ann=3 and Bob=7. CInt throws on a non-numeric ID.
+            If bGBuddy.Length = bGBuddyID.Length AndAlso strIDs <> "" Then
                 For iGBud As Integer = 0 To UBound(bGBuddy)
                     m_Buddies.Add(New Buddy(CInt(bGBuddyID(iGBud)), bGBuddy(iGBud), True))
                 Next
@@ -158,8 +158,9 @@ Namespace Logbook
 #Region "IEquatable Functions"
         Public Overloads Function Equals(ByVal other As BuddyGroup) As Boolean Implements System.IEquatable(Of BuddyGroup).Equals
             ' Only linked IDs are compared, in list order, so unlinked buddies are ignored. Two
-            ' groups with no linked buddies are equal, and "3,7" differs from "7,3".
-            If ToIDString() = other.ToIDString() Then
+            ' groups with no linked buddies are equal, and "3,7" differs from "7,3". No group
+            ' equals Nothing.
+            If other IsNot Nothing AndAlso ToIDString() = other.ToIDString() Then
                 Return True
             Else
                 Return False
@@ -181,11 +182,11 @@ Namespace Logbook
         End Function
 
         Public Overloads Shared Operator =(ByVal BuddyGroup1 As BuddyGroup, ByVal BuddyGroup2 As BuddyGroup) As Boolean
-            Return BuddyGroup1.Equals(BuddyGroup2)
+            Return Object.Equals(BuddyGroup1, BuddyGroup2)
         End Operator
 
         Public Overloads Shared Operator <>(ByVal BuddyGroup1 As BuddyGroup, ByVal BuddyGroup2 As BuddyGroup) As Boolean
-            Return Not BuddyGroup1.Equals(BuddyGroup2)
+            Return Not Object.Equals(BuddyGroup1, BuddyGroup2)
         End Operator
 #End Region
 

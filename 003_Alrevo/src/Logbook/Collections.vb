@@ -585,10 +585,10 @@ Public Class Collections
       End Select
     End If
 
-    ' Sort works on strings, not numbers, so the metric end pressures come out as "0", "10",
-    ' "100", "110" ... "150", "20", "30" and so on.
+    ' The texts are sorted by their numbers, so the metric end pressures come out as "0", "10",
+    ' "20" ... "150".
     Pressures = RemoveDoubleItems(Pressures)
-    Pressures.Sort()
+    Pressures.Sort(Function(a, b) CDbl(a).CompareTo(CDbl(b)))
 
     Return Pressures
   End Function

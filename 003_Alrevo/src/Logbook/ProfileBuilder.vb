@@ -676,8 +676,8 @@ Public Class ProfileBuilder
         m_ProfilePoints4 = Len(m_ProfileString4) / m_BlockLength4
         m_ProfilePoints5 = Len(m_ProfileString5) / m_BlockLength5
 
-        ' Dive time in minutes comes from the first non-empty track. For example, 720 samples at a
-        ' 5-second interval give 60 minutes.
+        ' Dive time in minutes comes from the first non-empty track, and is 0 when every track is
+        ' empty. For example, 720 samples at a 5-second interval give 60 minutes.
         If m_ProfilePoints1 > 0 Then
             m_DiveTime = (m_ProfilePoints1 * m_Interval) / 60
         ElseIf m_ProfilePoints2 > 0 Then
@@ -688,6 +688,8 @@ Public Class ProfileBuilder
             m_DiveTime = (m_ProfilePoints4 * m_Interval) / 60
         ElseIf m_ProfilePoints5 > 0 Then
             m_DiveTime = (m_ProfilePoints5 * m_Interval) / 60
+        Else
+            m_DiveTime = 0
         End If
 
 
@@ -728,7 +730,7 @@ Public Class ProfileBuilder
             ' blocks, sample 2 starts at 13.
             IStart = (i * m_BlockLength1) + 1
         Next
-        m_AvgDepth /= SACCounter
+        If SACCounter > 0 Then m_AvgDepth /= SACCounter
         m_DiveTimeSAC = (SACCounter * m_Interval) / 60
 
         IStart = 1
@@ -786,7 +788,7 @@ Public Class ProfileBuilder
 
             IStart = (i * m_BlockLength2) + 1
         Next
-        m_AvgTemp /= m_ProfilePoints2
+        If m_ProfilePoints2 > 0 Then m_AvgTemp /= m_ProfilePoints2
 
         IStart = 1
         If m_ProfilePoints3 > 0 Then
@@ -1226,10 +1228,10 @@ Public Class ProfileBuilder
         If RBT < 0 Then RBT = 0
 
         ' Temp
-        Dim Block As String = Right("000" & CStr(Math.Round(Temp, 1) * 10), 3)
+        Dim Block As String = Right("000" & CStr(CInt(Math.Round(Temp, 1) * 10)), 3)
 
         ' Pres
-        Block &= Right("0000" & CStr(Math.Round(Pres, 1) * 10), 4)
+        Block &= Right("0000" & CStr(CInt(Math.Round(Pres, 1) * 10)), 4)
 
         ' Tank
         Block &= Right("0" & Tank, 1)
@@ -1266,10 +1268,10 @@ Public Class ProfileBuilder
     Public Sub Append3(ByVal Pres2 As Single, ByVal Pres3 As Single, ByVal HeartR As Integer, ByVal Comp As Integer)
 
         ' Pres2
-        Dim Block As String = Right("0000" & CStr(Math.Round(Pres2, 1) * 10), 4)
+        Dim Block As String = Right("0000" & CStr(CInt(Math.Round(Pres2, 1) * 10)), 4)
 
         ' Pres3
-        Block &= Right("0000" & CStr(Math.Round(Pres3, 1) * 10), 4)
+        Block &= Right("0000" & CStr(CInt(Math.Round(Pres3, 1) * 10)), 4)
 
         ' Heartrate
         Block &= Right("000" & HeartR, 3)
@@ -1794,7 +1796,7 @@ Public Class ProfileBuilder
     End Function
     Public Function GetTemperature(ByVal Divetime As TimeSpan, ByVal Metric As Boolean) As Single
 
-        If m_ProfileString2 = "" Then
+        If m_ProfileString2 = "" OrElse m_Interval = 0 Then
             Return Nothing
         End If
 
@@ -2021,9 +2023,11 @@ Public Class ProfileBuilder
         Dim ProfilePosition As Integer
         Dim IndexFoundBefore As Long = Nothing
 
-        Dim IndexFoundAfter As Long = m_ProfilePoints2 - 1
+        Dim IndexFoundAfter As Long
 
         Dim CompareTankID As String = GetTankID(AtIndex)
+        ' GetTankID has recounted profile 2, so the forward side starts at its last sample.
+        IndexFoundAfter = m_ProfilePoints2 - 1
 
         ' Start with the profile position BEFORE the search position
         For idx = AtIndex To 0 Step -1

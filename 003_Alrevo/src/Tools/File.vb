@@ -197,8 +197,8 @@ Public Class File
         ' exception reaches the caller.
         Directory.Delete(TargetDir, False)
 
-        ' The result is always False. Success shows only as the absence of an exception.
-        Return Nothing
+        ' A failure throws, so the result is always True.
+        Return True
     End Function
 
     ''' <summary>
@@ -271,6 +271,7 @@ Public Class File
                 prog.Start()
             Catch ex As Exception
             End Try
+            prog.Dispose()
         Else
             ' Fehlermeldung anzeigen
             Dim strText As String

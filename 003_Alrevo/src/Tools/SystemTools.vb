@@ -40,26 +40,26 @@ Public Class SystemTools
     End Function
 
     ''' <summary>
-    ''' Needs major 6 or higher and minor 1 or higher, e.g. 6.1 gives True and 6.0 gives False.
+    ''' Needs version 6.1 or higher, e.g. 6.1 and 10.0 give True and 6.0 gives False.
     ''' </summary>
     Public Shared Function RunsOnWin7() As Boolean
         If Environment.OSVersion.Version.Major < 6 Then
             Return False
         End If
-        If Environment.OSVersion.Version.Minor < 1 Then
+        If Environment.OSVersion.Version.Major = 6 AndAlso Environment.OSVersion.Version.Minor < 1 Then
             Return False
         End If
         Return True
     End Function
 
     ''' <summary>
-    ''' Needs major 6 or higher and minor 2 or higher, e.g. 6.2 gives True and 6.1 gives False.
+    ''' Needs version 6.2 or higher, e.g. 6.2 and 10.0 give True and 6.1 gives False.
     ''' </summary>
     Public Shared Function RunsOnWin8() As Boolean
         If Environment.OSVersion.Version.Major < 6 Then
             Return False
         End If
-        If Environment.OSVersion.Version.Minor < 2 Then
+        If Environment.OSVersion.Version.Major = 6 AndAlso Environment.OSVersion.Version.Minor < 2 Then
             Return False
         End If
         Return True

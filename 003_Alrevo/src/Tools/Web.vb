@@ -36,9 +36,11 @@ Public Class Web
     End Sub
 
     Public Shared Function WebDownload(ByVal URL As String) As IO.Stream
-        Dim client As New WebClient
+        Dim stream As Byte()
         ' Loads the whole response into memory; the returned stream starts at position 0.
-        Dim stream As Byte() = client.DownloadData(URL)
+        Using client As New WebClient
+            stream = client.DownloadData(URL)
+        End Using
         Dim memStream As New IO.MemoryStream(stream)
         Return memStream
     End Function
@@ -61,7 +63,7 @@ Public Class Web
 
         Dim Output As String
         Dim PatternAllLinks As String = "<a\b[^>]*>(.*?)</a>"
-        Dim Matches As MatchCollection = Regex.Matches(HtmlSource, PatternAllLinks, RegexOptions.IgnoreCase Or RegexOptions.Multiline)
+        Dim Matches As MatchCollection = Regex.Matches(HtmlSource, PatternAllLinks, RegexOptions.IgnoreCase Or RegexOptions.Multiline Or RegexOptions.Singleline)
         Dim Links As New List(Of String)
         Dim PatternHref As String = "href\s*=\s*[""'].*?[""']"
         For Each m As Match In Matches
