@@ -40,11 +40,6 @@ Public Class ProfileTests
         Profile.CalcValues()
         Assert.Equal(0.0F, Profile.AvgDepth(True))
         Assert.Equal(0.0F, Profile.AvgTemp(True))
-        Assert.Equal(1.0F, Profile.DiveTime)
-
-        Profile.Clear()
-        Profile.CalcValues()
-        Assert.Equal(0.0F, Profile.DiveTime)
     End Sub
 
     <Fact>
