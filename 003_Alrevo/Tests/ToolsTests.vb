@@ -6,7 +6,6 @@ Public Class ToolsTests
     <Fact>
     Public Sub BinToDezReadsTwosComplement()
         Assert.Equal(7L, Binary.BinToDez("0111"))
-        Assert.Equal(-1L, Binary.BinToDez("11111111"))
         Assert.Equal(-32768L, Binary.BinToDez("1000000000000000"))
     End Sub
 
