@@ -580,7 +580,7 @@ Public Class Libdivecomputer
 
             ' The level name loses its DC_LOGLEVEL_ prefix, so DC_LOGLEVEL_DEBUG is written as
             ' DEBUG.
-            LogMessage = String.Format("{0}: {1}", CObj(loglevel.ToString().Replace("DC_LOGLEVEL_", "")), CObj(message)) & vbCrLf
+            LogMessage = String.Format("{0}: {1}", loglevel.ToString().Replace("DC_LOGLEVEL_", ""), message) & vbCrLf
 
         Else
 
@@ -725,8 +725,7 @@ Public Class Libdivecomputer
 #Region "BackgroundWorkers"
 
     Public Sub DownloadSensusUltra()
-        Dim Starttime As New DateTime(2000, 1, 1)
-        DownloadSensusUltra(Starttime)
+        DownloadSensusUltra(New DateTime(2000, 1, 1))
     End Sub
 
     Public Sub DownloadSensusUltra(ByVal StopDate As DateTime)
@@ -739,8 +738,7 @@ Public Class Libdivecomputer
     End Sub
 
     Public Sub DownloadUwatecSmart()
-        Dim Timestamp As New DateTime(2000, 1, 1)
-        DownloadUwatecSmart(Timestamp)
+        DownloadUwatecSmart(New DateTime(2000, 1, 1))
     End Sub
 
     Public Sub DownloadUwatecSmart(ByVal StopDate As DateTime)
@@ -823,7 +821,7 @@ Public Class Libdivecomputer
         Dim ptrEvent As IntPtr
         Dim eventCallback As New device_event_callback(AddressOf Me.EventCallback)
         Dim calledback As dive_callback = New dive_callback(AddressOf SensusUltraCallback)
-        Dim m_Events As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
+        Dim EventMask As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
                                DeviceEvent.DEVICE_EVENT_PROGRESS Or
                                DeviceEvent.DEVICE_EVENT_DEVINFO Or
                                DeviceEvent.DEVICE_EVENT_CLOCK
@@ -846,15 +844,14 @@ Public Class Libdivecomputer
                 If File.Exists(m_Logfile) Then File.Delete(m_Logfile)
             Catch ex As Exception
             End Try
-            Dim log As LibdivecomputerContext.dc_logfunc_t = New LibdivecomputerContext.dc_logfunc_t(AddressOf LogCallback)
-            m_Context.LogFunc = log
+            m_Context.LogFunc = New LibdivecomputerContext.dc_logfunc_t(AddressOf LogCallback)
             m_Context.LogLevel = LibdivecomputerContext.eLogLevel.DC_LOGLEVEL_ALL
         End If
         Status = dc_device_open(m_Device, m_Context.m_Context, gotDescriptor.m_Descriptor, m_PortName)
         If Not ConfirmSuccess(m_Device, Status) Then Return Status
 
         ' set event callback
-        Status = dc_device_set_events(m_Device, m_Events, eventCallback, ptrEvent)
+        Status = dc_device_set_events(m_Device, EventMask, eventCallback, ptrEvent)
 
         ' Cleared before enumeration, so the list holds only this session's dives.
         m_DataList.Clear()
@@ -903,7 +900,7 @@ Public Class Libdivecomputer
         Dim ptrEvent As IntPtr
         Dim eventCallback As New device_event_callback(AddressOf Me.EventCallback)
         Dim calledback As dive_callback = New dive_callback(AddressOf UwatecSmartCallback)
-        Dim m_Events As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
+        Dim EventMask As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
                                DeviceEvent.DEVICE_EVENT_PROGRESS Or
                                DeviceEvent.DEVICE_EVENT_DEVINFO Or
                                DeviceEvent.DEVICE_EVENT_CLOCK
@@ -928,15 +925,14 @@ Public Class Libdivecomputer
                 If File.Exists(m_Logfile) Then File.Delete(m_Logfile)
             Catch ex As Exception
             End Try
-            Dim log As LibdivecomputerContext.dc_logfunc_t = New LibdivecomputerContext.dc_logfunc_t(AddressOf LogCallback)
-            m_Context.LogFunc = log
+            m_Context.LogFunc = New LibdivecomputerContext.dc_logfunc_t(AddressOf LogCallback)
             m_Context.LogLevel = LibdivecomputerContext.eLogLevel.DC_LOGLEVEL_ALL
         End If
 
         Status = dc_device_open(m_Device, m_Context.m_Context, gotDescriptor.m_Descriptor, m_PortName)
         If Not ConfirmSuccess(m_Device, Status) Then Return Status
 
-        Status = dc_device_set_events(m_Device, m_Events, eventCallback, ptrEvent)
+        Status = dc_device_set_events(m_Device, EventMask, eventCallback, ptrEvent)
 
         BWorker.ReportProgress(0, StatusMessage.DeviceHandshake)
         m_DeviceType = dc_device_get_type(m_Device)
@@ -990,7 +986,7 @@ Public Class Libdivecomputer
 
         Dim ptrEvent As IntPtr
         Dim eventCallback As New device_event_callback(AddressOf Me.EventCallback)
-        Dim m_Events As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
+        Dim EventMask As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
                                DeviceEvent.DEVICE_EVENT_PROGRESS Or
                                DeviceEvent.DEVICE_EVENT_DEVINFO Or
                                DeviceEvent.DEVICE_EVENT_CLOCK
@@ -1008,8 +1004,7 @@ Public Class Libdivecomputer
                 If File.Exists(m_Logfile) Then File.Delete(m_Logfile)
             Catch ex As Exception
             End Try
-            Dim log As LibdivecomputerContext.dc_logfunc_t = New LibdivecomputerContext.dc_logfunc_t(AddressOf LogCallback)
-            m_Context.LogFunc = log
+            m_Context.LogFunc = New LibdivecomputerContext.dc_logfunc_t(AddressOf LogCallback)
             m_Context.LogLevel = LibdivecomputerContext.eLogLevel.DC_LOGLEVEL_ALL
         End If
 
@@ -1018,7 +1013,7 @@ Public Class Libdivecomputer
 
         m_DeviceType = dc_device_get_type(m_Device)
 
-        Status = dc_device_set_events(m_Device, m_Events, eventCallback, ptrEvent)
+        Status = dc_device_set_events(m_Device, EventMask, eventCallback, ptrEvent)
         If Not ConfirmSuccess(m_Device, Status) Then Return Status
 
         ' dump data from device
@@ -1070,7 +1065,7 @@ Public Class Libdivecomputer
         Dim Status As DeviceStatusEnum
         Dim ptrEvent As IntPtr
         Dim eventCallback As New device_event_callback(AddressOf Me.EventCallback)
-        Dim m_Events As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
+        Dim EventMask As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
                                DeviceEvent.DEVICE_EVENT_PROGRESS Or
                                DeviceEvent.DEVICE_EVENT_DEVINFO Or
                                DeviceEvent.DEVICE_EVENT_CLOCK
@@ -1089,8 +1084,7 @@ Public Class Libdivecomputer
                 If File.Exists(m_Logfile) Then File.Delete(m_Logfile)
             Catch ex As Exception
             End Try
-            Dim log As LibdivecomputerContext.dc_logfunc_t = New LibdivecomputerContext.dc_logfunc_t(AddressOf LogCallback)
-            m_Context.LogFunc = log
+            m_Context.LogFunc = New LibdivecomputerContext.dc_logfunc_t(AddressOf LogCallback)
             m_Context.LogLevel = LibdivecomputerContext.eLogLevel.DC_LOGLEVEL_ALL
         End If
 
@@ -1099,7 +1093,7 @@ Public Class Libdivecomputer
 
         m_DeviceType = dc_device_get_type(m_Device)
 
-        Status = dc_device_set_events(m_Device, m_Events, eventCallback, ptrEvent)
+        Status = dc_device_set_events(m_Device, EventMask, eventCallback, ptrEvent)
         Status = dc_device_dump(m_Device, Buffer)
         If Not ConfirmSuccess(m_Device, Status) Then Return Status
 
@@ -1140,7 +1134,7 @@ Public Class Libdivecomputer
         Dim ptrEvent As IntPtr
         Dim eventCallback As New device_event_callback(AddressOf Me.EventCallback)
         Dim calledback As dive_callback = New dive_callback(AddressOf UniversalCallback)
-        Dim m_Events As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
+        Dim EventMask As UInteger = DeviceEvent.DEVICE_EVENT_WAITING Or
                                DeviceEvent.DEVICE_EVENT_PROGRESS Or
                                DeviceEvent.DEVICE_EVENT_DEVINFO Or
                                DeviceEvent.DEVICE_EVENT_CLOCK
@@ -1152,8 +1146,7 @@ Public Class Libdivecomputer
                 If File.Exists(m_Logfile) Then File.Delete(m_Logfile)
             Catch ex As Exception
             End Try
-            Dim log As LibdivecomputerContext.dc_logfunc_t = New LibdivecomputerContext.dc_logfunc_t(AddressOf LogCallback)
-            m_Context.LogFunc = log
+            m_Context.LogFunc = New LibdivecomputerContext.dc_logfunc_t(AddressOf LogCallback)
             m_Context.LogLevel = LibdivecomputerContext.eLogLevel.DC_LOGLEVEL_ALL
         End If
 
@@ -1161,7 +1154,7 @@ Public Class Libdivecomputer
         If Not ConfirmSuccess(m_Device, Status) Then Return Status
 
         ' set event callback
-        Status = dc_device_set_events(m_Device, m_Events, eventCallback, ptrEvent)
+        Status = dc_device_set_events(m_Device, EventMask, eventCallback, ptrEvent)
         If Not ConfirmSuccess(m_Device, Status) Then Return Status
 
         ' this is the real thing
@@ -1223,7 +1216,7 @@ Public Class Libdivecomputer
 
                 ' The first 9 bytes are the version data that DLUwatecSmart writes ahead of the
                 ' dive blocks.
-                m_Handshake = reader.ReadBytes(9)
+                m_Handshake = reader.ReadBytes(SmartVersionSize)
                 RaiseEvent HandshakeReceived()
 
                 Do While Not fs.Position >= fs.Length
@@ -1289,12 +1282,12 @@ Public Class Libdivecomputer
 
     Private Sub BWorker_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles BWorker.ProgressChanged
         ' UserState carries the StatusMessage that was boxed by ReportProgress.
-        Dim Message As StatusMessage = CType(CInt(e.UserState), StatusMessage)
+        Dim Message As StatusMessage = CType(e.UserState, StatusMessage)
         RaiseEvent StatusUpdate(e.ProgressPercentage, Message)
     End Sub
 
     Private Sub BWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BWorker.RunWorkerCompleted
-        Dim Status As DeviceStatusEnum = CType(CInt(e.Result), DeviceStatusEnum)
+        Dim Status As DeviceStatusEnum = CType(e.Result, DeviceStatusEnum)
         RaiseEvent DownloadComplete(Status)
     End Sub
 

@@ -14,10 +14,7 @@ Public Class LibdivecomputerContext
 
     Public Sub New()
         ' The native call writes the new handle into m_Context through the ByRef argument.
-        Dim a As Libdivecomputer.DeviceStatusEnum = dc_context_new(m_Context)
-
-        If a <> Libdivecomputer.DeviceStatusEnum.DC_STATUS_SUCCESS Then
-        End If
+        dc_context_new(m_Context)
     End Sub
 
     Public WriteOnly Property LogLevel As eLogLevel

@@ -339,24 +339,22 @@ Public Class LibdivecomputerParser
     ''' Lets the library choose the parser from an open device handle.
     ''' </summary>
     Public Sub CreateParser(ByVal Device As IntPtr)
-        Dim dcStatus As Libdivecomputer.DeviceStatusEnum
-        dcStatus = dc_parser_new(Parser, Device)
+        dc_parser_new(Parser, Device)
     End Sub
     ''' <summary>
     ''' Each overload handles only the device types whose native constructor takes those arguments.
     ''' For any other type, Parser is left unchanged.
     ''' </summary>
     Public Sub CreateParser(ByVal DType As Libdivecomputer.DeviceTypeEnum)
-        Dim dcStatus As Libdivecomputer.DeviceStatusEnum
         Select Case DType
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_SUUNTO_SOLUTION
-                dcStatus = suunto_solution_parser_create(Parser)
+                suunto_solution_parser_create(Parser)
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_SUUNTO_VYPER
-                dcStatus = suunto_vyper_parser_create(Parser)
+                suunto_vyper_parser_create(Parser)
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_OCEANIC_VTPRO
-                dcStatus = oceanic_vtpro_parser_create(Parser)
+                oceanic_vtpro_parser_create(Parser)
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_ATOMICS_COBALT
-                dcStatus = atomics_cobalt_parser_create(Parser)
+                atomics_cobalt_parser_create(Parser)
         End Select
     End Sub
     ''' <summary>
@@ -364,64 +362,58 @@ Public Class LibdivecomputerParser
     ''' time to wall-clock time.
     ''' </summary>
     Public Sub CreateParser(ByVal DType As Libdivecomputer.DeviceTypeEnum, ByVal devtime As UInt32, ByVal systime As Int64)
-        Dim dcStatus As Libdivecomputer.DeviceStatusEnum
         Select Case DType
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_REEFNET_SENSUS
-                dcStatus = reefnet_sensus_parser_create(Parser, devtime, systime)
+                reefnet_sensus_parser_create(Parser, devtime, systime)
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_REEFNET_SENSUSPRO
-                dcStatus = reefnet_sensuspro_parser_create(Parser, devtime, systime)
+                reefnet_sensuspro_parser_create(Parser, devtime, systime)
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_REEFNET_SENSUSULTRA
-                dcStatus = reefnet_sensusultra_parser_create(Parser, devtime, systime)
+                reefnet_sensusultra_parser_create(Parser, devtime, systime)
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_UWATEC_ALADIN, Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_UWATEC_MEMOMOUSE
-                dcStatus = uwatec_memomouse_parser_create(Parser, devtime, systime)
+                uwatec_memomouse_parser_create(Parser, devtime, systime)
         End Select
     End Sub
     Public Sub CreateParser(ByVal DType As Libdivecomputer.DeviceTypeEnum, ByVal model As UInt32)
-        Dim dcStatus As Libdivecomputer.DeviceStatusEnum
         Select Case DType
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_HW_OSTC, Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_HW_FROG
-                dcStatus = hw_ostc_parser_create(Parser, model)
+                hw_ostc_parser_create(Parser, model)
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_MARES_DARWIN
-                dcStatus = mares_darwin_parser_create(Parser, model)
+                mares_darwin_parser_create(Parser, model)
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_CRESSI_EDY, Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_ZEAGLE_N2ITION3
-                dcStatus = cressi_edy_parser_create(Parser, model)
+                cressi_edy_parser_create(Parser, model)
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_MARES_NEMO, Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_MARES_PUCK
-                dcStatus = mares_nemo_parser_create(Parser, model)
+                mares_nemo_parser_create(Parser, model)
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_OCEANIC_ATOM2
-                dcStatus = oceanic_atom2_parser_create(Parser, model)
+                oceanic_atom2_parser_create(Parser, model)
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_OCEANIC_VEO250
-                dcStatus = oceanic_veo250_parser_create(Parser, model)
+                oceanic_veo250_parser_create(Parser, model)
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_SUUNTO_VYPER2, Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_SUUNTO_D9
-                dcStatus = suunto_d9_parser_create(Parser, model)
+                suunto_d9_parser_create(Parser, model)
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_SUUNTO_EON
                 ' The Eon constructor takes a signed int, so model is narrowed here.
-                dcStatus = suunto_eon_parser_create(Parser, CInt(model))
+                suunto_eon_parser_create(Parser, CInt(model))
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_MARES_ICONHD
-                dcStatus = mares_iconhd_parser_create(Parser, model)
+                mares_iconhd_parser_create(Parser, model)
         End Select
     End Sub
     Public Sub CreateParser(ByVal DType As Libdivecomputer.DeviceTypeEnum, ByVal model As UInt32, ByVal devtime As UInt32, ByVal systime As Int64)
-        Dim dcStatus As Libdivecomputer.DeviceStatusEnum
         Select Case DType
             Case Libdivecomputer.DeviceTypeEnum.DEVICE_TYPE_UWATEC_SMART
-                dcStatus = uwatec_smart_parser_create(Parser, model, devtime, systime)
+                uwatec_smart_parser_create(Parser, model, devtime, systime)
         End Select
 
     End Sub
     Public Sub SetData(ByRef data() As Byte, ByRef size As UInt32)
-        Dim dcStatus As Libdivecomputer.DeviceStatusEnum
-        dcStatus = dc_parser_set_data(Parser, data, size)
+        dc_parser_set_data(Parser, data, size)
     End Sub
     Public Sub SetData(ByRef address As IntPtr, ByRef size As UInt32)
-        Dim dcStatus As Libdivecomputer.DeviceStatusEnum
-        dcStatus = dc_parser_set_data(Parser, address, size)
+        dc_parser_set_data(Parser, address, size)
     End Sub
     ''' <summary>
     ''' After this, the handle must not be used until CreateParser runs again.
     ''' </summary>
     Public Sub CloseParser()
-        Dim dcStatus As Libdivecomputer.DeviceStatusEnum
-        dcStatus = dc_parser_destroy(Parser)
+        dc_parser_destroy(Parser)
     End Sub
     ''' <summary>
     ''' The dive's start on the whole minute, as the logbook keeps it (the seconds are dropped);
@@ -437,22 +429,21 @@ Public Class LibdivecomputerParser
         Return GetHeaderValue(FieldType, 0UI)
     End Function
     Public Function GetHeaderValue(FieldType As parser_field_type_t, ByVal Flags As UInt32) As Object
-        Dim dcStatus As Libdivecomputer.DeviceStatusEnum
         Select Case FieldType
             ' Each field must be read into the exact type the library writes for it. Dive time and
             ' gas mix count are unsigned ints, and the depths are doubles. Using the wrong
             ' overload misreads the value.
             Case parser_field_type_t.DC_FIELD_DIVETIME, parser_field_type_t.DC_FIELD_GASMIX_COUNT
                 Dim value As UInt32
-                dcStatus = dc_parser_get_field(Parser, FieldType, Flags, value)
+                dc_parser_get_field(Parser, FieldType, Flags, value)
                 Return value
             Case parser_field_type_t.DC_FIELD_MAXDEPTH, parser_field_type_t.DC_FIELD_AVGDEPTH
                 Dim value As Double
-                dcStatus = dc_parser_get_field(Parser, FieldType, Flags, value)
+                dc_parser_get_field(Parser, FieldType, Flags, value)
                 Return value
             Case parser_field_type_t.DC_FIELD_GASMIX
                 Dim value As gasmix_t
-                dcStatus = dc_parser_get_field(Parser, FieldType, Flags, value)
+                dc_parser_get_field(Parser, FieldType, Flags, value)
                 ' The mix arrives as fractions from 0 to 1 and is turned into percent. For
                 ' example, oxygen 0.32 becomes 32. Flags is both the gas mix index passed to the
                 ' library and the tank number.
@@ -472,7 +463,7 @@ Public Class LibdivecomputerParser
         ProfileB.Clear()
         TempDive = pDive
         Try
-            Dim status As Libdivecomputer.DeviceStatusEnum = dc_parser_samples_foreach(Parser, cb, IntPtr.Zero)
+            dc_parser_samples_foreach(Parser, cb, IntPtr.Zero)
         Catch ex As Exception
 
         End Try

@@ -26,40 +26,40 @@ Public Class Universal
     Private m_OnlyNewDives As Boolean
 
     Public Sub New()
-        For Each a As LibdivecomputerDescriptor In LibdivecomputerDescriptor.GetDevices
+        For Each Descriptor As LibdivecomputerDescriptor In LibdivecomputerDescriptor.GetDevices
 
             ' Vendor and product are joined with no separator, so "Uwatec" and "Aladin Pro" form
             ' the key "UwatecAladin Pro".
-            Select Case a.Vendor & a.Product
+            Select Case Descriptor.Vendor & Descriptor.Product
                 ' One descriptor yields several display entries that share it; only the name
                 ' differs.
                 Case "UwatecAladin Pro"
-                    DevList.Add(New Device(a.Vendor, a, "Aladin Pro"))
-                    DevList.Add(New Device(a.Vendor, a, "Aladin Pro Nitrox"))
-                    DevList.Add(New Device(a.Vendor, a, "Aladin Air X"))
-                    DevList.Add(New Device(a.Vendor, a, "Aladin Air X Nitrox"))
-                    DevList.Add(New Device(a.Vendor, a, "Aladin Air X O2"))
+                    DevList.Add(New Device(Descriptor.Vendor, Descriptor, "Aladin Pro"))
+                    DevList.Add(New Device(Descriptor.Vendor, Descriptor, "Aladin Pro Nitrox"))
+                    DevList.Add(New Device(Descriptor.Vendor, Descriptor, "Aladin Air X"))
+                    DevList.Add(New Device(Descriptor.Vendor, Descriptor, "Aladin Air X Nitrox"))
+                    DevList.Add(New Device(Descriptor.Vendor, Descriptor, "Aladin Air X O2"))
 
                 Case "UwatecAladin Air Twin"
-                    DevList.Add(New Device(a.Vendor, a, "Aladin Air"))
+                    DevList.Add(New Device(Descriptor.Vendor, Descriptor, "Aladin Air"))
 
                 Case "UwatecGalileo Trimix"
-                    DevList.Add(New Device(a.Vendor, a, "Galileo Luna Trimix", False))
-                    DevList.Add(New Device(a.Vendor, a, "Galileo Sol Trimix", False))
-                    DevList.Add(New Device(a.Vendor, a, "Galileo Terra Trimix", False))
+                    DevList.Add(New Device(Descriptor.Vendor, Descriptor, "Galileo Luna Trimix", False))
+                    DevList.Add(New Device(Descriptor.Vendor, Descriptor, "Galileo Sol Trimix", False))
+                    DevList.Add(New Device(Descriptor.Vendor, Descriptor, "Galileo Terra Trimix", False))
 
                 ' Listed under Subgear rather than the descriptor's vendor, so
                 ' GetDeviceList("Subgear") includes it.
                 Case "SeemannXP5"
-                    DevList.Add(New Device("Subgear", a, "XP5"))
+                    DevList.Add(New Device("Subgear", Descriptor, "XP5"))
 
                 Case "SubgearXP-10"
-                    DevList.Add(New Device("Subgear", a, "XP10"))
+                    DevList.Add(New Device("Subgear", Descriptor, "XP10"))
 
                 ' Contains compares through IEquatable, that is by manufacturer and name, so a
                 ' repeated vendor and product is added once.
                 Case "OceanicOC1", "AerisElite T3", "AerisEpic"
-                    Dim ComputerObject As New Device(a.Vendor, a, a.Product)
+                    Dim ComputerObject As New Device(Descriptor.Vendor, Descriptor, Descriptor.Product)
 
                     If DevList.Contains(ComputerObject) Then Continue For
                     DevList.Add(ComputerObject)
@@ -73,19 +73,19 @@ Public Class Universal
 
                     ' Uwatec Smart and Atomics Cobalt families get no port, and SetupLibDC then
                     ' leaves LibDC.PortName unset.
-                    If a.Type = Libdivecomputer.eDeviceFamily.DC_FAMILY_UWATEC_SMART OrElse a.Type = Libdivecomputer.eDeviceFamily.DC_FAMILY_ATOMICS_COBALT Then
+                    If Descriptor.Type = Libdivecomputer.eDeviceFamily.DC_FAMILY_UWATEC_SMART OrElse Descriptor.Type = Libdivecomputer.eDeviceFamily.DC_FAMILY_ATOMICS_COBALT Then
                         NeedPort = False
                     Else
                         NeedPort = True
                     End If
 
                     ' Only these two families are flagged as Bluetooth.
-                    If a.Type = Libdivecomputer.eDeviceFamily.DC_FAMILY_SHEARWATER_PREDATOR OrElse a.Type = Libdivecomputer.eDeviceFamily.DC_FAMILY_HW_FROG Then
+                    If Descriptor.Type = Libdivecomputer.eDeviceFamily.DC_FAMILY_SHEARWATER_PREDATOR OrElse Descriptor.Type = Libdivecomputer.eDeviceFamily.DC_FAMILY_HW_FROG Then
                         IsBluetooth = True
                     Else
                         IsBluetooth = False
                     End If
-                    DevList.Add(New Device(a.Vendor, a, a.Product, NeedPort, IsBluetooth))
+                    DevList.Add(New Device(Descriptor.Vendor, Descriptor, Descriptor.Product, NeedPort, IsBluetooth))
             End Select
         Next
 
@@ -159,10 +159,9 @@ Public Class Universal
         Dim dbConn As New DBConn
         Dim dbData As DataRow
         Dim datafile As String = Common.AppDataPath & "Downloader.db"
-        Dim FirmwareVersion As String = ""
-        ' True when the database file already exists; the False branch creates the Fingerprint
-        ' table first.
-        Dim NewDB As Boolean = File.Exists(datafile)
+        Dim DllVersion As String = ""
+        ' Without the database file, the Fingerprint table is created first.
+        Dim DBExists As Boolean = File.Exists(datafile)
         Dim NextID As Integer
         Dim sqlQuery As String
 
@@ -174,9 +173,9 @@ Public Class Universal
 
         ' The Version column receives the file version of the libdivecomputer DLL, and stays empty
         ' when that file is missing.
-        If File.Exists(m_DllFile) Then FirmwareVersion = FileVersionInfo.GetVersionInfo(m_DllFile).FileVersion
+        If File.Exists(m_DllFile) Then DllVersion = FileVersionInfo.GetVersionInfo(m_DllFile).FileVersion
 
-        If NewDB = False Then
+        If DBExists = False Then
             sqlQuery = "CREATE TABLE Fingerprint(ID INTEGER PRIMARY KEY, DLDate TEXT, Manufacturer TEXT, Model TEXT, Serial TEXT, Version TEXT, Fingerprint BLOB)"
             If dbConn.SQLQuery(sqlQuery) = -1 Then Exit Sub
             NextID = 1
@@ -186,7 +185,7 @@ Public Class Universal
 
         ' Matches on manufacturer and model only, while GetFingerprint also filters on Serial. The
         ' first matching row is updated in place instead of adding another.
-        sqlQuery = String.Format("SELECT * FROM " & "Fingerprint" & " WHERE Manufacturer='{0}' AND Model='{1}'", EscapeSql(DevDevice.Manufacturer), EscapeSql(DevDevice.DeviceName))
+        sqlQuery = String.Format("SELECT * FROM Fingerprint WHERE Manufacturer='{0}' AND Model='{1}'", EscapeSql(DevDevice.Manufacturer), EscapeSql(DevDevice.DeviceName))
         dbConn.LoadData(sqlQuery, "Fingerprint")
 
         If dbConn.DBTable.Rows.Count = 0 Then
@@ -202,7 +201,7 @@ Public Class Universal
         dbData("Manufacturer") = DevDevice.Manufacturer
         dbData("Model") = DevDevice.DeviceName
         dbData("Serial") = DevInfo.Serial
-        dbData("Version") = FirmwareVersion
+        dbData("Version") = DllVersion
         dbData("Fingerprint") = Fingerprint
 
         If dbConn.DBTable.Rows.Count = 0 Then dbConn.DBTable.Rows.Add(dbData)
@@ -223,7 +222,7 @@ Public Class Universal
 
         ' Rows(0) is the most recent download for this exact unit. Nothing means no stored
         ' fingerprint, and the caller then sets none.
-        sqlQuery = String.Format("SELECT * FROM " & "Fingerprint" & " WHERE Manufacturer='{0}' AND Model='{1}' AND Serial='{2}' ORDER BY DLDate DESC", EscapeSql(DevDevice.Manufacturer), EscapeSql(DevDevice.DeviceName), DevInfo.Serial)
+        sqlQuery = String.Format("SELECT * FROM Fingerprint WHERE Manufacturer='{0}' AND Model='{1}' AND Serial='{2}' ORDER BY DLDate DESC", EscapeSql(DevDevice.Manufacturer), EscapeSql(DevDevice.DeviceName), DevInfo.Serial)
         dbConn.LoadData(sqlQuery, "Fingerprint")
         If dbConn.DBTable.Rows.Count = 0 Then
             dbConn.CloseDB()
@@ -250,7 +249,7 @@ Public Class Universal
 
         If dbConn.OpenDB = False Then Return False
 
-        sqlQuery = String.Format("SELECT * FROM " & "Fingerprint" & " WHERE Manufacturer='{0}' AND Model='{1}'", EscapeSql(Manufacturer), EscapeSql(Model))
+        sqlQuery = String.Format("SELECT * FROM Fingerprint WHERE Manufacturer='{0}' AND Model='{1}'", EscapeSql(Manufacturer), EscapeSql(Model))
         dbConn.LoadData(sqlQuery, "Fingerprint")
 
         Dim Found As Boolean = dbConn.DBTable.Rows.Count > 0
@@ -315,7 +314,7 @@ Public Class Universal
 
         ' ParseData inserts each dive at index 0, so numbers run opposite to arrival: blocks A, B,
         ' C give the list C, B, A, numbered 1, 2, 3.
-        For i = 0 To m_DiveList.Count - 1 Step 1
+        For i = 0 To m_DiveList.Count - 1
             m_DiveList(i).Number = i + 1
         Next
         RaiseEvent DownloadComplete()
