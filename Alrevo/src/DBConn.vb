@@ -420,8 +420,6 @@ Public Class DBConn
 
     Public Function LoadData(ByVal SQLstr As String, ByVal Tabelle As String) As Boolean
 
-        Dim TableS As String = Tabelle
-
         ' The data set and view are replaced here. References taken earlier from DBDataSet or
         ' DBDataView keep pointing at the old objects.
         m_DBDataView = Nothing
@@ -445,9 +443,9 @@ Public Class DBConn
                     ' builders in UpdateData need it to generate UPDATE and DELETE statements, and
                     ' OverwriteChanges matches rows by that key alone.
                     m_DataAdapterOle.MissingSchemaAction = MissingSchemaAction.AddWithKey
-                    m_DataAdapterOle.Fill(m_DBDataSet, TableS)
-                    m_DBDataView = New DataView(m_DBDataSet.Tables(TableS))
-                    m_DBTable = m_DBDataSet.Tables(TableS)
+                    m_DataAdapterOle.Fill(m_DBDataSet, Tabelle)
+                    m_DBDataView = New DataView(m_DBDataSet.Tables(Tabelle))
+                    m_DBTable = m_DBDataSet.Tables(Tabelle)
                     cmdGetIdentity = New OleDb.OleDbCommand()
                     ' @@IDENTITY returns the last identity produced on this connection. That is
                     ' why the command shares m_ConnOle with the adapter.
@@ -463,25 +461,25 @@ Public Class DBConn
                 If (m_ConnMySql.State = ConnectionState.Open) Then
                     m_DataAdapterMySql = New System.Data.Odbc.OdbcDataAdapter(SQLstr, m_ConnMySql)
                     m_DataAdapterMySql.MissingSchemaAction = MissingSchemaAction.AddWithKey
-                    m_DataAdapterMySql.Fill(m_DBDataSet, TableS)
-                    m_DBDataView = New DataView(m_DBDataSet.Tables(TableS))
-                    m_DBTable = m_DBDataSet.Tables(TableS)
+                    m_DataAdapterMySql.Fill(m_DBDataSet, Tabelle)
+                    m_DBDataView = New DataView(m_DBDataSet.Tables(Tabelle))
+                    m_DBTable = m_DBDataSet.Tables(Tabelle)
                 End If
             ElseIf (m_DBType = DBTypes.SqlServerFile) Or (m_DBType = DBTypes.SqlServerDB) Then
                 If (m_ConnSql.State = ConnectionState.Open) Then
                     m_DataAdapterSql = New System.Data.SqlClient.SqlDataAdapter(SQLstr, m_ConnSql)
                     m_DataAdapterSql.MissingSchemaAction = MissingSchemaAction.AddWithKey
-                    m_DataAdapterSql.Fill(m_DBDataSet, TableS)
-                    m_DBDataView = New DataView(m_DBDataSet.Tables(TableS))
-                    m_DBTable = m_DBDataSet.Tables(TableS)
+                    m_DataAdapterSql.Fill(m_DBDataSet, Tabelle)
+                    m_DBDataView = New DataView(m_DBDataSet.Tables(Tabelle))
+                    m_DBTable = m_DBDataSet.Tables(Tabelle)
                 End If
             ElseIf (m_DBType = DBTypes.SQLiteDB) Then
                 If (m_ConnSqlite.State = ConnectionState.Open) Then
                     m_DataAdapterSqlite = New System.Data.SQLite.SQLiteDataAdapter(SQLstr, m_ConnSqlite)
                     m_DataAdapterSqlite.MissingSchemaAction = MissingSchemaAction.AddWithKey
-                    m_DataAdapterSqlite.Fill(m_DBDataSet, TableS)
-                    m_DBDataView = New DataView(m_DBDataSet.Tables(TableS))
-                    m_DBTable = m_DBDataSet.Tables(TableS)
+                    m_DataAdapterSqlite.Fill(m_DBDataSet, Tabelle)
+                    m_DBDataView = New DataView(m_DBDataSet.Tables(Tabelle))
+                    m_DBTable = m_DBDataSet.Tables(Tabelle)
                 End If
             End If
             Return True
@@ -628,12 +626,12 @@ Public Class DBConn
         ' New rows with no ID get consecutive values after the highest ID in the database table of
         ' the same name. Example: if Max(ID) is 41, three such rows get 42, 43 and 44. IDs already
         ' set on other added rows are not taken into account. The table needs an ID column.
-        Dim strNeueID As Long = GetNextID(DBTable.TableName)
+        Dim NextID As Long = GetNextID(DBTable.TableName)
         Dim dr As DataRow
         For Each dr In DBTable.Rows
             If (dr.RowState = DataRowState.Added) AndAlso (dr("ID") Is System.DBNull.Value) Then
-                dr("ID") = strNeueID
-                strNeueID = strNeueID + 1
+                dr("ID") = NextID
+                NextID = NextID + 1
             End If
         Next
     End Sub

@@ -227,7 +227,6 @@ Public Class frmDownload
     Private Sub ImportDives()
         Dim NextNr As Integer
         Dim CurDive As Dive = Nothing
-        Dim CurNr As Integer
         Dim OriginalNr As Integer
         Dim ImportCount As Integer = 0
         Dim DiveCount = clsUniversal.DiveList.Count

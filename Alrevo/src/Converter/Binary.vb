@@ -94,10 +94,8 @@ Public Class Binary
                     Binary = Binary & "1"
                 End If
             Next I
-            Dim lol As Long
             ' The inverted string starts with 0, so this call always takes the unsigned branch.
-            lol = BinToDez(Binary)
-            BinToDez = -(lol + 1)
+            BinToDez = -(BinToDez(Binary) + 1)
         End If
     End Function
     '******Wandelt eine Hexadezimalzahl in eine Dezimalzahl um. Bsp.: FF = 255******

@@ -27,7 +27,6 @@ Public Class Collections
   ''' <returns></returns>
   ''' <remarks></remarks>
   Public Shared Function GetCountryList(ByVal OnlyLinked As Boolean) As List(Of Country)
-    Dim Country As Country
     Dim Countries As New List(Of Country)
     Dim Command As String
     Dim cRow As DataRow
@@ -81,7 +80,6 @@ Public Class Collections
   ''' <returns></returns>
   ''' <remarks></remarks>
   Public Shared Function GetCityList(ByVal FromCountry As String, ByVal OnlyLinked As Boolean) As List(Of City)
-    Dim City As City
     Dim Cities As New List(Of City)
     Dim Command As String
     Dim cRow As DataRow
@@ -141,7 +139,6 @@ Public Class Collections
   ''' <returns></returns>
   ''' <remarks></remarks>
   Public Shared Function GetPlaceList(ByVal FromCity As String, ByVal OnlyLinked As Boolean) As List(Of Place)
-    Dim Place As Place
     Dim Places As New List(Of Place)
     Dim Command As String
     Dim cRow As DataRow
@@ -957,7 +954,6 @@ Public Class Collections
   ''' <returns></returns>
   ''' <remarks></remarks>
   Public Shared Function GetTripList(ByVal WithEmptyItem As Boolean) As List(Of Trip)
-    Dim Trip As Trip
     Dim Trips As New List(Of Trip)
     Dim Command As String
     Dim Row As DataRow
@@ -983,7 +979,6 @@ Public Class Collections
   ''' <returns></returns>
   ''' <remarks></remarks>
   Public Shared Function GetShopList(ByVal WithEmptyItem As Boolean) As List(Of Shop)
-    Dim Shop As Shop
     Dim Shops As New List(Of Shop)
     Dim Command As String
     Dim Row As DataRow

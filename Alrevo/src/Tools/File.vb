@@ -67,8 +67,7 @@ Public Class File
     ''' Liest einen Systempfad aus
     ''' </summary>
     Public Shared Function GetSpecialFolder(mFolder As Environment.SpecialFolder) As String
-        Dim strFolder As String = Environment.GetFolderPath(mFolder)
-        Return strFolder
+        Return Environment.GetFolderPath(mFolder)
     End Function
 
     ''' <summary>
@@ -125,10 +124,9 @@ Public Class File
     End Function
 
     Private Shared Function GetLongPath(ByVal sShortFilename As String) As String
-        Dim lBufferLen As Integer
         Dim sLongFileName As String
         sLongFileName = New String(" "c, 1024)
-        lBufferLen = GetLongPathName(sShortFilename, sLongFileName, sLongFileName.Length)
+        GetLongPathName(sShortFilename, sLongFileName, sLongFileName.Length)
         Return StripTerminator(sLongFileName)
     End Function
 

@@ -174,14 +174,14 @@ Public Class SystemTools
     Public Shared Function GetBluetoothPortNames() As String()
 
         Dim ListBP As List(Of String) = New List(Of String)
-        Dim sNukedDeviceString As New System.Text.StringBuilder(250)
+        Dim TargetPath As New System.Text.StringBuilder(250)
 
         For i As Integer = 1 To 50
-            Dim sNuked As String = "COM" & i.ToString
+            Dim PortName As String = "COM" & i.ToString
             ' A result above 0 means the name maps to a device; that device path is then checked
             ' for the Bluetooth modem driver name.
-            If QueryDosDevice(sNuked, sNukedDeviceString, sNukedDeviceString.Capacity) > 0 Then
-                If sNukedDeviceString.ToString.Contains("BthModem") Then ListBP.Add(sNuked)
+            If QueryDosDevice(PortName, TargetPath, TargetPath.Capacity) > 0 Then
+                If TargetPath.ToString.Contains("BthModem") Then ListBP.Add(PortName)
             End If
         Next
 

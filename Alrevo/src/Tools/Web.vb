@@ -41,8 +41,7 @@ Public Class Web
         Using client As New WebClient
             stream = client.DownloadData(URL)
         End Using
-        Dim memStream As New IO.MemoryStream(stream)
-        Return memStream
+        Return New IO.MemoryStream(stream)
     End Function
 
     Public Shared Function IsEmail(ByVal Email As String) As Boolean
