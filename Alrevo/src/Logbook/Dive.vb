@@ -755,8 +755,7 @@ Public Class Dive
     ''' Loads the stored tanks for the dive, then applies the list check above.
     ''' </summary>
     Public Shared Function IsRebreatherDive(DiveID As Integer) As Boolean
-        Dim Tanks As List(Of Tank) = Logbook.Collections.GetTankList(DiveID)
-        Return IsRebreatherDive(Tanks)
+        Return IsRebreatherDive(Logbook.Collections.GetTankList(DiveID))
     End Function
 End Class
 End Namespace

@@ -35,15 +35,13 @@ Public Class Info
     Public Shared ReadOnly Property FirstDive() As Integer
         Get
             ' Uses dive Number, not ID, so this reflects numbering rather than insertion order.
-            Dim Number As Integer = ToNumericInt(LogDB.SQLScalar("SELECT Min(Number) AS DiveNumber FROM Logbook"))
-            Return Number
+            Return ToNumericInt(LogDB.SQLScalar("SELECT Min(Number) AS DiveNumber FROM Logbook"))
         End Get
     End Property
 
     Public Shared ReadOnly Property LastDive() As Integer
         Get
-            Dim Number As Integer = ToNumericInt(LogDB.SQLScalar("SELECT Max(Number) AS DiveNumber FROM Logbook"))
-            Return Number
+            Return ToNumericInt(LogDB.SQLScalar("SELECT Max(Number) AS DiveNumber FROM Logbook"))
         End Get
     End Property
 
