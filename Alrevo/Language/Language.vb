@@ -113,13 +113,11 @@ Public Class Language
         ' A new ResourceManager is built on each call, so a language change applies to the next
         ' text loaded.
         ResMan = GetResMan()
-        Dim Temp As String
-        ' For example, ID 42 looks up the key "str42".
-        Temp = "str" & ResID.ToString
 
         Dim ret As String
         Try
-            ret = ResMan.GetString(Temp)
+            ' For example, ID 42 looks up the key "str42".
+            ret = ResMan.GetString("str" & ResID.ToString)
         Catch ex As Exception
             ret = "### error loading text " & ResID.ToString & " ###"
         End Try
@@ -193,7 +191,7 @@ Public Class Language
         ' This sets the field directly, so LanguageChanged is not raised, unlike with
         ' SelectedLanguage. Enum.Parse is case-sensitive and throws on a name that is not a
         ' member.
-        m_SelectedLanguage = CType(CInt(System.Enum.Parse(GetType(eLanguages), LanguageName)), eLanguages)
+        m_SelectedLanguage = CType(System.Enum.Parse(GetType(eLanguages), LanguageName), eLanguages)
     End Sub
 
 End Class
