@@ -61,10 +61,10 @@ Public Class ImportRulesTests
 
     <Fact>
     Public Sub GeoWritesDegreesAndDecimalMinutes()
-        Assert.Equal("N 47° 30.000'", Geo.DoubleToWG84(47.5, Geo.eCoordinateType.Latitude))
-        Assert.Equal("S 33° 51.300'", Geo.DoubleToWG84(-33.855, Geo.eCoordinateType.Latitude))
-        Assert.Equal("W 8° 15.000'", Geo.DoubleToWG84("-8.25", Geo.eCoordinateType.Longitude))
-        Assert.Equal("E 10° 0.000'", Geo.DoubleToWG84(9.9999999, Geo.eCoordinateType.Longitude))
+        Assert.Equal("N 47° 30.000'", Geo.DoubleToWGS84(47.5, Geo.eCoordinateType.Latitude))
+        Assert.Equal("S 33° 51.300'", Geo.DoubleToWGS84(-33.855, Geo.eCoordinateType.Latitude))
+        Assert.Equal("W 8° 15.000'", Geo.DoubleToWGS84("-8.25", Geo.eCoordinateType.Longitude))
+        Assert.Equal("E 10° 0.000'", Geo.DoubleToWGS84(9.9999999, Geo.eCoordinateType.Longitude))
     End Sub
 
     <Fact>

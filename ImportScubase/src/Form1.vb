@@ -92,26 +92,26 @@ ByVal e As System.EventArgs) Handles Me.Load
         Dim DBL As DBConn
         Dim Limit As Integer
         Dim Taucherdaten As String
-        Dim Dtank As System.Data.DataTable
-        Dim Atemp, AtempCal As System.Data.DataTable
-        Dim iAtemp As Integer
-        Dim WP As System.Data.DataTable
+        Dim DecoTimes As System.Data.DataTable
+        Dim StopTimes, StopDepths As System.Data.DataTable
+        Dim iStopDepth As Integer
+        Dim Pressures As System.Data.DataTable
         Dim DFTable As System.Data.DataTable
-        Dim ProfilPoint As System.Data.DataTable
-        Dim HasTemp, HasDepth, HasTank, HasP4Depth, HasP5Temp As Boolean
+        Dim Temperatures As System.Data.DataTable
+        Dim HasTemp, HasDecoTime, HasTank, HasStopTime, HasStopDepth As Boolean
         Dim IsWaves As Boolean
 
         Dim dtB, dtT As Integer
         Dim tTemp, tPresS As Single
-        Dim p4Tank, p4Depth As Single
-        Dim p5Temp As Single
+        Dim DecoTime, StopTime As Single
+        Dim StopDepth As Single
 
         Dim ImpMeldung, Meldung As String
         Dim Tauchnummer As Integer = 0
         Dim NumberImported As Integer = 0
-        Dim IgnoreColum As Integer = 0
+        Dim IgnoredColumns As Integer = 0
         Dim timeX As Integer
-        Dim startTime As Integer
+        Dim Interval As Integer
         Dim Depth As Single
 
         ' %1 becomes the count imported so far and %2 the number of selected dives, e.g. "3 of 12
@@ -318,7 +318,7 @@ ByVal e As System.EventArgs) Handles Me.Load
                                     ' The time between the first two depth samples becomes the
                                     ' profile's sample interval. Every later time is treated as a
                                     ' multiple of it, and it is also stored as ProfileInt.
-                                    startTime = SbDB.DBTable.Rows(1)("DiveTime") - SbDB.DBTable.Rows(0)("DiveTime")
+                                    Interval = SbDB.DBTable.Rows(1)("DiveTime") - SbDB.DBTable.Rows(0)("DiveTime")
                                     Profile.Clear()
 
                                     'Messwert 1
@@ -340,7 +340,7 @@ ByVal e As System.EventArgs) Handles Me.Load
                                         ' with samples at 20 and 50 gives timeX 20, 30, 40, so the
                                         ' depth at 50 is appended three times. The depth list
                                         ' therefore stays on an even time grid.
-                                        If (SbDB.DBTable.Rows(n)("DiveTime") - SbDB.DBTable.Rows(n - 1)("DiveTime")) > startTime Then
+                                        If (SbDB.DBTable.Rows(n)("DiveTime") - SbDB.DBTable.Rows(n - 1)("DiveTime")) > Interval Then
                                             timeX = SbDB.DBTable.Rows(n - 1)("DiveTime")
 
                                             'Werte zwischen einfügen
@@ -353,7 +353,7 @@ ByVal e As System.EventArgs) Handles Me.Load
                                                 End If
 
                                                 Profile.Append1(Depth)
-                                                timeX += startTime
+                                                timeX += Interval
                                             Loop
                                         Else
                                             'Messwerte übertragen
@@ -370,11 +370,11 @@ ByVal e As System.EventArgs) Handles Me.Load
                                     'Profil 5 Temperatur einlesen
                                     SbDB.LoadData("SELECT * FROM Profiles WHERE DiveID = " & DFTable.Rows(dPoint)("DiveID") & " AND Series = 5 ORDER BY DiveTime", "Profile")
 
-                                    ProfilPoint = SbDB.DBTable
+                                    Temperatures = SbDB.DBTable
 
-                                    If ProfilPoint.Rows.Count > 0 Then
+                                    If Temperatures.Rows.Count > 0 Then
                                         HasTemp = True
-                                        tTemp = ProfilPoint.Rows(0)("ProfileValue")
+                                        tTemp = Temperatures.Rows(0)("ProfileValue")
 
                                         If optImperial.Checked Then
                                             tTemp = Calculations.Units.impConvert(tTemp, Calculations.Units.eConvType.FahrenhToCelsius, 2, False, False)
@@ -386,11 +386,11 @@ ByVal e As System.EventArgs) Handles Me.Load
 
                                     'Profil 9 Tankdruck
                                     SbDB.LoadData("SELECT * FROM Profiles WHERE DiveID = " & DFTable.Rows(dPoint)("DiveID") & " AND Series = 9 ORDER BY DiveTime", "Profile")
-                                    WP = SbDB.DBTable
+                                    Pressures = SbDB.DBTable
 
-                                    If WP.Rows.Count > 0 Then
+                                    If Pressures.Rows.Count > 0 Then
                                         HasTank = True
-                                        tPresS = WP.Rows(0)("ProfileValue")
+                                        tPresS = Pressures.Rows(0)("ProfileValue")
 
                                         If optImperial.Checked Then
                                             tPresS = Calculations.Units.impConvert(tPresS, Calculations.Units.eConvType.PsiToBar, 2, False, False)
@@ -406,13 +406,13 @@ ByVal e As System.EventArgs) Handles Me.Load
                                         dtB = 0
                                         dtT = 0
 
-                                        ' Step i stands for time i * startTime. A sample is taken
+                                        ' Step i stands for time i * Interval. A sample is taken
                                         ' at the first step that reaches its DiveTime; until the
                                         ' next one, the last value is carried forward.
                                         For i = 1 To Profile.ProfilePoints(1)
-                                            If dtB < ProfilPoint.Rows.Count Then
-                                                If ProfilPoint.Rows(dtB)("DiveTime") <= i * startTime Then
-                                                    tTemp = ProfilPoint.Rows(dtB)("ProfileValue")
+                                            If dtB < Temperatures.Rows.Count Then
+                                                If Temperatures.Rows(dtB)("DiveTime") <= i * Interval Then
+                                                    tTemp = Temperatures.Rows(dtB)("ProfileValue")
 
                                                     If optImperial.Checked Then
                                                         tTemp = Calculations.Units.impConvert(tTemp, Calculations.Units.eConvType.FahrenhToCelsius, 2, False, False)
@@ -422,9 +422,9 @@ ByVal e As System.EventArgs) Handles Me.Load
                                                 End If
                                             End If
 
-                                            If dtT < WP.Rows.Count Then
-                                                If WP.Rows(dtT)("DiveTime") <= i * startTime Then
-                                                    tPresS = WP.Rows(dtT)("ProfileValue")
+                                            If dtT < Pressures.Rows.Count Then
+                                                If Pressures.Rows(dtT)("DiveTime") <= i * Interval Then
+                                                    tPresS = Pressures.Rows(dtT)("ProfileValue")
 
                                                     If optImperial.Checked Then
                                                         tPresS = Calculations.Units.impConvert(tPresS, Calculations.Units.eConvType.PsiToBar, 2, False, False)
@@ -444,92 +444,92 @@ ByVal e As System.EventArgs) Handles Me.Load
 
                                     'Profil 4 einlesen
                                     SbDB.LoadData("SELECT * FROM Profiles WHERE DiveID = " & DFTable.Rows(dPoint)("DiveID") & " AND Series = 4 ORDER BY DiveTime", "Profile")
-                                    Dtank = SbDB.DBTable
+                                    DecoTimes = SbDB.DBTable
 
-                                    If Dtank.Rows.Count > 0 Then
-                                        HasDepth = True
-                                        p4Tank = Dtank.Rows(0)("ProfileValue")
+                                    If DecoTimes.Rows.Count > 0 Then
+                                        HasDecoTime = True
+                                        DecoTime = DecoTimes.Rows(0)("ProfileValue")
                                     Else
-                                        HasDepth = False
-                                        p4Tank = 0
+                                        HasDecoTime = False
+                                        DecoTime = 0
                                     End If
 
                                     'Profil 3
                                     SbDB.LoadData("SELECT * FROM Profiles WHERE DiveID = " & DFTable.Rows(dPoint)("DiveID") & " AND Series = 3 ORDER BY DiveTime", "Profile")
-                                    Atemp = SbDB.DBTable
+                                    StopTimes = SbDB.DBTable
 
-                                    If Atemp.Rows.Count > 0 Then
-                                        HasP4Depth = True
-                                        p4Depth = Atemp.Rows(0)("ProfileValue")
+                                    If StopTimes.Rows.Count > 0 Then
+                                        HasStopTime = True
+                                        StopTime = StopTimes.Rows(0)("ProfileValue")
                                     Else
-                                        HasP4Depth = False
-                                        p4Depth = 0
+                                        HasStopTime = False
+                                        StopTime = 0
                                     End If
 
                                     'Profil 1
                                     SbDB.LoadData("SELECT * FROM Profiles WHERE DiveID = " & DFTable.Rows(dPoint)("DiveID") & " AND Series = 1 ORDER BY DiveTime", "Profile")
-                                    AtempCal = SbDB.DBTable
+                                    StopDepths = SbDB.DBTable
 
-                                    If AtempCal.Rows.Count > 0 Then
-                                        HasP5Temp = True
-                                        p5Temp = AtempCal.Rows(0)("ProfileValue")
+                                    If StopDepths.Rows.Count > 0 Then
+                                        HasStopDepth = True
+                                        StopDepth = StopDepths.Rows(0)("ProfileValue")
 
                                         If optImperial.Checked Then
-                                            p5Temp = Calculations.Units.impConvert(p5Temp, Calculations.Units.eConvType.FeetToMeter, 2, False, False)
+                                            StopDepth = Calculations.Units.impConvert(StopDepth, Calculations.Units.eConvType.FeetToMeter, 2, False, False)
                                         End If
                                     Else
-                                        HasP5Temp = False
-                                        p5Temp = 0
+                                        HasStopDepth = False
+                                        StopDepth = 0
                                     End If
 
                                     ' Profile4 is built only when at least one of series 4, 3 or 1
                                     ' has rows; otherwise Append4 is never called for this dive.
-                                    If HasDepth Or HasP4Depth Or HasP5Temp Then
+                                    If HasDecoTime Or HasStopTime Or HasStopDepth Then
 
                                         Profile.CalcValues()
                                         dtB = 0
                                         dtT = 0
-                                        iAtemp = 0
+                                        iStopDepth = 0
 
                                         ' This uses the same step rule as the series 5 and 9 loop:
                                         ' a sample is taken at the first step that reaches its
                                         ' time, else the previous value repeats.
                                         For i = 1 To Profile.ProfilePoints(1)
-                                            If dtB < Dtank.Rows.Count Then
-                                                If Dtank.Rows(dtB)("DiveTime") <= i * startTime Then
-                                                    p4Tank = Dtank.Rows(dtB)("ProfileValue")
+                                            If dtB < DecoTimes.Rows.Count Then
+                                                If DecoTimes.Rows(dtB)("DiveTime") <= i * Interval Then
+                                                    DecoTime = DecoTimes.Rows(dtB)("ProfileValue")
                                                     dtB += 1
                                                 End If
                                             End If
 
-                                            If dtT < Atemp.Rows.Count Then
-                                                If Atemp.Rows(dtT)("DiveTime") <= i * startTime Then
-                                                    p4Depth = Atemp.Rows(dtT)("ProfileValue")
+                                            If dtT < StopTimes.Rows.Count Then
+                                                If StopTimes.Rows(dtT)("DiveTime") <= i * Interval Then
+                                                    StopTime = StopTimes.Rows(dtT)("ProfileValue")
                                                     dtT += 1
                                                 End If
                                             End If
 
-                                            If iAtemp < AtempCal.Rows.Count Then
-                                                If AtempCal.Rows(iAtemp)("DiveTime") <= i * startTime Then
-                                                    p5Temp = AtempCal.Rows(iAtemp)("ProfileValue")
+                                            If iStopDepth < StopDepths.Rows.Count Then
+                                                If StopDepths.Rows(iStopDepth)("DiveTime") <= i * Interval Then
+                                                    StopDepth = StopDepths.Rows(iStopDepth)("ProfileValue")
 
                                                     If optImperial.Checked Then
-                                                        p5Temp = Calculations.Units.impConvert(p5Temp, Calculations.Units.eConvType.FeetToMeter, 2, False, False)
+                                                        StopDepth = Calculations.Units.impConvert(StopDepth, Calculations.Units.eConvType.FeetToMeter, 2, False, False)
                                                     End If
 
-                                                    iAtemp += 1
+                                                    iStopDepth += 1
                                                 End If
                                             End If
 
                                             ' CInt rounds to the nearest whole number with halves
                                             ' to even, e.g. 2.5 gives 2 and 3.5 gives 4.
-                                            Profile.Append4(CInt(p4Tank), CInt(p4Depth), CInt(p5Temp))
+                                            Profile.Append4(CInt(DecoTime), CInt(StopTime), CInt(StopDepth))
                                         Next
 
                                     End If
 
                                     'Profil in Dataset bringen
-                                    .Item("ProfileInt") = startTime
+                                    .Item("ProfileInt") = Interval
                                     .Item("Profile") = Profile(1)
                                     .Item("Profile2") = Profile(2)
                                     .Item("Profile4") = Profile(4)
@@ -583,10 +583,10 @@ ByVal e As System.EventArgs) Handles Me.Load
             ' equipment and trip copies below never reach ErrHandler or show a message.
             On Error Resume Next
 
-            If IgnoreColum > 0 Then
+            If IgnoredColumns > 0 Then
                 ' This is the number of skipped columns per selected dive, e.g. 48 skips over 3
                 ' dives gives 16.
-                strProt += "Ignored Columns: " & (IgnoreColum / SelList.Count).ToString
+                strProt += "Ignored Columns: " & (IgnoredColumns / SelList.Count).ToString
             End If
 
         End If
@@ -620,11 +620,11 @@ ByVal e As System.EventArgs) Handles Me.Load
                 'Lat Lon
                 If Not dRowW("SiteLatitude") Is System.DBNull.Value Then
                     ' A DBNull coordinate leaves Lat or Lon unset.
-                    dRow.Item("Lat") = Converter.Geo.DoubleToWG84(dRowW("SiteLatitude"), Converter.Geo.eCoordinateType.Latitude)
+                    dRow.Item("Lat") = Converter.Geo.DoubleToWGS84(dRowW("SiteLatitude"), Converter.Geo.eCoordinateType.Latitude)
                 End If
 
                 If Not dRowW("SiteLongitude") Is System.DBNull.Value Then
-                    dRow.Item("Lon") = Converter.Geo.DoubleToWG84(dRowW("SiteLongitude"), Converter.Geo.eCoordinateType.Longitude)
+                    dRow.Item("Lon") = Converter.Geo.DoubleToWGS84(dRowW("SiteLongitude"), Converter.Geo.eCoordinateType.Longitude)
                 End If
 
                 'Water
@@ -776,7 +776,7 @@ ErrHandler:
         ' written.
         Select Case Err.Number
             Case 5
-                IgnoreColum += 1
+                IgnoredColumns += 1
                 Resume Next
 
         End Select

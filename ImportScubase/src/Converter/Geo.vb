@@ -12,7 +12,7 @@ Namespace Converter
         ''' degrees, then decimal minutes. 47.5 as a latitude gives "N 47° 30.000'", -8.25 as a
         ''' longitude gives "W 8° 15.000'".
         ''' </summary>
-        Public Shared Function DoubleToWG84(ByVal Value As Object, ByVal CoordinateType As eCoordinateType) As String
+        Public Shared Function DoubleToWGS84(ByVal Value As Object, ByVal CoordinateType As eCoordinateType) As String
             Dim Degrees As Double = CDbl(Value)
             Dim Hemisphere As String
             If CoordinateType = eCoordinateType.Latitude Then
