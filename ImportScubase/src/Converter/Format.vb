@@ -13,26 +13,17 @@ Public Class Format
             Return True
         End If
 
-        Dim tmpDbl As System.Nullable(Of Double)
-        Dim tmpLng As System.Nullable(Of Long)
-        Dim tmpInt As System.Nullable(Of Integer)
-        Dim tmpSng As System.Nullable(Of Single)
-
         If TypeOf value Is System.Nullable(Of Integer) Then
-            tmpInt = CType(value, System.Nullable(Of Integer))
-            Return Not tmpInt.HasValue
+            Return Not CType(value, System.Nullable(Of Integer)).HasValue
         End If
         If TypeOf value Is System.Nullable(Of Long) Then
-            tmpLng = CType(value, System.Nullable(Of Long))
-            Return Not tmpLng.HasValue
+            Return Not CType(value, System.Nullable(Of Long)).HasValue
         End If
         If TypeOf value Is System.Nullable(Of Double) Then
-            tmpDbl = CType(value, System.Nullable(Of Double))
-            Return Not tmpDbl.HasValue
+            Return Not CType(value, System.Nullable(Of Double)).HasValue
         End If
         If TypeOf value Is System.Nullable(Of Single) Then
-            tmpSng = CType(value, System.Nullable(Of Single))
-            Return Not tmpSng.HasValue
+            Return Not CType(value, System.Nullable(Of Single)).HasValue
         End If
 
         ' Anything whose text is empty, such as "", also counts as null. Other values reach the
@@ -385,8 +376,8 @@ Public Class Format
             Dim sValue As String
             ' Both comma and period become the current decimal separator, so "1,5" and "1.5" both
             ' read as 1.5. Thousands separators are not told apart from decimal marks.
-            sValue = Value.ToString.Replace(",", CStr(nfi.NumberDecimalSeparator))
-            sValue = sValue.ToString.Replace(".", CStr(nfi.NumberDecimalSeparator))
+            sValue = Value.ToString.Replace(",", nfi.NumberDecimalSeparator)
+            sValue = sValue.Replace(".", nfi.NumberDecimalSeparator)
             If IsNumeric(sValue) Then
                 Return CDbl(sValue)
             Else
@@ -401,19 +392,18 @@ Public Class Format
             Return ""
         Else
             Dim sValue As String
-            sValue = Value.ToString.Replace(",", CStr(nfi.NumberDecimalSeparator))
-            sValue = sValue.ToString.Replace(".", CStr(nfi.NumberDecimalSeparator))
+            sValue = Value.ToString.Replace(",", nfi.NumberDecimalSeparator)
+            sValue = sValue.Replace(".", nfi.NumberDecimalSeparator)
             Return sValue
         End If
     End Function
     Public Shared Function CommaToPeriod(ByVal Value As Double) As String
         Dim nfi As Globalization.NumberFormatInfo = Globalization.NumberFormatInfo.CurrentInfo
-        Return Value.ToString.Replace(CStr(nfi.NumberDecimalSeparator), ".")
+        Return Value.ToString.Replace(nfi.NumberDecimalSeparator, ".")
     End Function
     Public Shared Function CommaToPeriod(ByVal Value As String) As String
         Dim nfi As Globalization.NumberFormatInfo = Globalization.NumberFormatInfo.CurrentInfo
-        Dim Str As String = Value.Replace(CStr(nfi.NumberDecimalSeparator), ".")
-        Return Str
+        Return Value.Replace(nfi.NumberDecimalSeparator, ".")
     End Function
 
     Public Shared Function FormatText(ByVal TextStr As String) As String

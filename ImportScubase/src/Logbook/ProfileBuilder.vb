@@ -385,7 +385,7 @@ Public Class ProfileBuilder
     ''' ReDim creates new arrays, so those separate once either side changes them.
     ''' </summary>
     Public Function Clone() As Object Implements System.ICloneable.Clone
-        Return (CType(Me.MemberwiseClone, ProfileBuilder))
+        Return Me.MemberwiseClone()
     End Function
 
     ''' <summary>
@@ -445,7 +445,7 @@ Public Class ProfileBuilder
             m_AvgDepth += Value
             m_ProfileArr1(0, CInt(i - 1)) = Value
             ' Start of the next block for Mid (1-based), i x 12 + 1; block 3 starts at 25.
-            Start = CLng(i * m_BlockLength1 + 1)
+            Start = i * m_BlockLength1 + 1
         Next
         If m_ProfilePoints1 > 0 Then m_AvgDepth = CSng(m_AvgDepth / m_ProfilePoints1)
 
@@ -503,7 +503,7 @@ Public Class ProfileBuilder
                 m_MinRBT = Value
             End If
 
-            Start = CLng(i * m_BlockLength2 + 1)
+            Start = i * m_BlockLength2 + 1
         Next
 
         If m_ProfilePoints2 > 0 Then m_AvgTemp = CSng(m_AvgTemp / m_ProfilePoints2)
@@ -553,7 +553,7 @@ Public Class ProfileBuilder
             If Value < m_MinHeartRate Then
                 m_MinHeartRate = Value
             End If
-            Start = CLng(i * m_BlockLength3 + 1)
+            Start = i * m_BlockLength3 + 1
         Next
 
         ' Deco
@@ -587,7 +587,7 @@ Public Class ProfileBuilder
             If Value < m_MinStopTime Then
                 m_MinStopTime = Value
             End If
-            Start = CLng(i * m_BlockLength4 + 1)
+            Start = i * m_BlockLength4 + 1
         Next
 
         ' CCR
@@ -624,7 +624,7 @@ Public Class ProfileBuilder
             If Value < m_MinCNS Then
                 m_MinCNS = Value
             End If
-            Start = CLng(i * m_BlockLength5 + 1)
+            Start = i * m_BlockLength5 + 1
         Next
     End Sub
 
@@ -672,40 +672,39 @@ Public Class ProfileBuilder
 
         Dim j As Long
         Dim k As Long
-        Dim a As String
-        Dim StoreLast As String = ""
+        Dim Field As String
         Dim StoreTempLast As String = ""
         Dim StorePresLast As String = ""
         If m_ProfileString2.Length > 0 Then
             For j = m_ProfileString2.Length - m_BlockLength2 To 0 Step -m_BlockLength2
-                a = m_ProfileString2.Substring(CInt(j), 3)
-                If StoreLast <> "" AndAlso
-                   StoreLast <> "000" AndAlso
-                   a = "000" Then
+                Field = m_ProfileString2.Substring(CInt(j), 3)
+                If StoreTempLast <> "" AndAlso
+                   StoreTempLast <> "000" AndAlso
+                   Field = "000" Then
                     ' Mid as a statement overwrites characters in place, so string length and
                     ' block alignment do not change.
-                    Mid(m_ProfileString2, CInt(j + 1), 3) = StoreLast
+                    Mid(m_ProfileString2, CInt(j + 1), 3) = StoreTempLast
                 Else
-                    StoreLast = a
+                    StoreTempLast = Field
                 End If
 
-                a = m_ProfileString2.Substring(CInt(j + 3), 4)
+                Field = m_ProfileString2.Substring(CInt(j + 3), 4)
                 If StorePresLast <> "" AndAlso
                    StorePresLast <> "0000" AndAlso
-                   a = "0000" Then
+                   Field = "0000" Then
                     Mid(m_ProfileString2, CInt(j + 4), 4) = StorePresLast
                 Else
-                    StorePresLast = a
+                    StorePresLast = Field
                 End If
             Next
         End If
 
         If m_ProfileString4.Length > 0 Then
             For j = 0 To m_ProfileString4.Length - m_BlockLength4 Step m_BlockLength4 'Start At the beginning!!!
-                a = m_ProfileString4.Substring(CInt(j), 3)
-                If a <> "000" Then
+                Field = m_ProfileString4.Substring(CInt(j), 3)
+                If Field <> "000" Then
                     For k = j To 0 Step -m_BlockLength4
-                        Mid(m_ProfileString4, CInt(k + 1), 3) = a
+                        Mid(m_ProfileString4, CInt(k + 1), 3) = Field
                     Next
                     Exit For
                 End If
